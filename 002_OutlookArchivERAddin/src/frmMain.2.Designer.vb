@@ -1,0 +1,64 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkIncludeSenderName1 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkIncludeSenderName2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkExtractAttachments As System.Windows.Forms.CheckBox
+    Friend WithEvents LabelStatus4 As System.Windows.Forms.Label
+    Friend WithEvents LabelStatus3 As System.Windows.Forms.Label
+    Friend WithEvents LabelStatus2 As System.Windows.Forms.Label
+    Friend WithEvents LabelStatus1 As System.Windows.Forms.Label
+    Friend WithEvents LabelStatus5 As System.Windows.Forms.Label
+    Friend WithEvents ProgressBar5 As System.Windows.Forms.ProgressBar
+    Friend WithEvents ProgressBar4 As System.Windows.Forms.ProgressBar
+    Friend WithEvents ProgressBar3 As System.Windows.Forms.ProgressBar
+    Friend WithEvents ProgressBar2 As System.Windows.Forms.ProgressBar
+    Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+    Friend WithEvents DateTimePicker2 As System.Windows.Forms.DateTimePicker
+    Friend WithEvents DateTimePicker1 As System.Windows.Forms.DateTimePicker
+    Friend WithEvents TreeView1 As System.Windows.Forms.TreeView
+    Friend WithEvents chkVCardCal As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDeleteAttachments As System.Windows.Forms.CheckBox
+    Friend WithEvents optExistingFiles1 As System.Windows.Forms.RadioButton
+    Friend WithEvents optExistingFiles3 As System.Windows.Forms.RadioButton
+    Friend WithEvents optExistingFiles2 As System.Windows.Forms.RadioButton
+    Friend WithEvents BackgroundWorker1 As System.ComponentModel.BackgroundWorker
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents chkDeleteMsg1 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDeleteMsg2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkRecurseFolders As System.Windows.Forms.CheckBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Command4 As System.Windows.Forms.Button
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents CommandButton2 As System.Windows.Forms.Button
+    Friend WithEvents ComboBox1 As System.Windows.Forms.ComboBox
+    Friend WithEvents txtMaxSubjectLen As System.Windows.Forms.TextBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents txtData3 As System.Windows.Forms.TextBox
+    Friend WithEvents txtData2 As System.Windows.Forms.TextBox
+    Friend WithEvents txtData1 As System.Windows.Forms.TextBox
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStripStatusLabel3 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents FolderBrowserDialog1 As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents Text1ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents Text2ToolStripMenuItem As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SelectAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+
+End Class

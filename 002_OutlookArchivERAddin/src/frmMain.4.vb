@@ -1,0 +1,215 @@
+Imports BrariRio.libhash
+Imports BrariRio.libtea
+Imports Microsoft.VisualBasic
+Imports System.Runtime.InteropServices
+Imports PriteZa = OutlookArchivERAddin
+Imports Microsoft.Office.Interop
+Imports OADInterop = Microsoft.Vbe.Interop
+Imports OADOffice = Microsoft.Office.Core
+Imports Microsoft.Office.Interop.Outlook
+
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+
+
+    ''' <summary>
+    ''' Scans one folder's items and adds the ones in the date range, or all of them when
+    ''' bolArchiveAll is set, to the running totals. It returns at once, or after the current item,
+    ''' once bolAnalyzing is cleared.
+    ''' </summary>
+    Public Sub AnalyzeSubFolders(ByRef oInFolder As Outlook.MAPIFolder)
+        Dim i As Long
+        Dim x As String
+        Dim ItemType As String
+        Dim oInMail As Long
+        Dim SenderName As String
+        Dim bolWillArchive As Boolean
+
+        'make sure analyze is still checked
+        If bolAnalyzing = False Then Exit Sub
+
+        ' Maximum grows first because setting Value above Maximum throws.
+        If ToolStripProgressBar1.Value + 1 > ToolStripProgressBar1.Maximum Then
+            ToolStripProgressBar1.Maximum = ToolStripProgressBar1.Value + 1
+        End If
+        ToolStripProgressBar1.Value = ToolStripProgressBar1.Value + 1
+        ProgressBar1.Value = ToolStripProgressBar1.Value
+
+        ProgressBar2.Maximum = oInFolder.Items.Count
+        Status_Folder.Text = TreeView1.SelectedNode.FullPath
+
+        ' The Outlook Items collection is 1-based, so ProgressBar2 runs from 1 to Count.
+        For i = 1 To oInFolder.Items.Count
+            ProgressBar2.Value = i
+
+            On Error Resume Next
+            ItemType = ""
+            ' Seeding Err.Number with 1 makes the loop run at least once. It then retries TypeName
+            ' until the read succeeds, with DoEvents between tries to keep the form responsive.
+            Err.Number = 1
+            Do While Err.Number <> 0
+                Err.Clear()
+                ItemType = TypeName(oInFolder.Items(i))
+                System.Windows.Forms.Application.DoEvents()
+            Loop
+            Err.Clear()
+
+            If bolArchiveAll Then
+                ' Reading Size makes an unreadable item raise an error, which the check below
+                ' counts as an access failure.
+                oInMail = oInFolder.Items(i).Size
+                bolWillArchive = True
+            Else
+
+                ' Both ends of the range are inclusive. Mail uses ReceivedTime, appointments use
+                ' Start, and every other type uses CreationTime.
+                Select Case ItemType
+                    Case "MailItem"
+                        bolWillArchive = (oInFolder.Items(i).ReceivedTime >= DateTimePicker1.Value) And (oInFolder.Items(i).ReceivedTime <= DateTimePicker2.Value)
+                    Case "AppointmentItem"
+                        bolWillArchive = (oInFolder.Items(i).Start >= DateTimePicker1.Value) And (oInFolder.Items(i).Start <= DateTimePicker2.Value)
+                    Case "ContactItem"
+                        bolWillArchive = (oInFolder.Items(i).CreationTime >= DateTimePicker1.Value) And (oInFolder.Items(i).CreationTime <= DateTimePicker2.Value)
+                    Case "NoteItem", "PostItem"
+                        bolWillArchive = (oInFolder.Items(i).CreationTime >= DateTimePicker1.Value) And (oInFolder.Items(i).CreationTime <= DateTimePicker2.Value)
+                    Case "TaskItem"
+                        bolWillArchive = (oInFolder.Items(i).CreationTime >= DateTimePicker1.Value) And (oInFolder.Items(i).CreationTime <= DateTimePicker2.Value)
+                    Case "OfficeDocumentItem"
+                        bolWillArchive = (oInFolder.Items(i).CreationTime >= DateTimePicker1.Value) And (oInFolder.Items(i).CreationTime <= DateTimePicker2.Value)
+                    Case Else
+                        bolWillArchive = (oInFolder.Items(i).CreationTime >= DateTimePicker1.Value) And (oInFolder.Items(i).CreationTime <= DateTimePicker2.Value)
+                End Select
+            End If
+
+            ' Any error since the Err.Clear above marks the item skipped. Resume Next is still
+            ' active here, so a failing Subject read inside the log line does not throw.
+            If Err.Number <> 0 Then
+                bolWillArchive = False
+                WriteLog("Skipping: " & ItemType & " Item " & oInFolder.Items(i).Subject & ".  Could not process/access the item.")
+                TotalAccessDenied += 1
+            End If
+
+            ' From here on, errors throw again except where Resume Next is switched back on.
+            On Error GoTo 0
+
+            If bolWillArchive Then
+                StatusMsg.Text = "Analyzing item " & Format(i) & "/" & Format(oInFolder.Items.Count) & " in folder " & oInFolder.Name & "..."
+                Select Case ItemType
+                    Case "MailItem"
+                        If oInFolder.Items(i).ConversationTopic <> "" Then
+                            x = Trim(CleanName(oInFolder.Items(i).ConversationTopic))
+                        Else
+                            x = Trim(CleanName(oInFolder.Items(i).Subject))
+                        End If
+                        ' For example, if intMaxSubjectLen is 10, "Quarterly report" becomes
+                        ' "Quarterly ". Trimming happens before the cut, so a trailing space can
+                        ' remain.
+                        If x = "" Then
+                            x = "(No Subject)"
+                        Else
+                            If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
+                        End If
+
+                        If chkIncludeSenderName1.Checked Then
+                            ' A sender that cannot be read does not stop the scan.
+                            On Error Resume Next
+                            SenderName = oInFolder.Items(i).SenderName
+                            On Error GoTo 0
+                            If CleanName(SenderName) <> "" Then
+                                ' When checked, the name reads "Sender [Topic]"; otherwise it
+                                ' reads "Topic [Sender]".
+                                If chkIncludeSenderName2.Checked Then
+                                    x = CleanName(SenderName) & " [" & x & "]"
+                                Else
+                                    x = x & " [" & CleanName(SenderName) & "]"
+                                End If
+                            End If
+                        End If
+                    Case "AppointmentItem"
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                    Case "ContactItem"
+                        x = Trim(CleanName(oInFolder.Items(i).FullName))
+                    Case "NoteItem", "PostItem"
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                    Case "TaskItem"
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                    Case "OfficeDocumentItem"
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                    Case "ReportItem"
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                    Case "MeetingItem"
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                    Case "TaskRequestItem"
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                    Case Else
+                        x = Trim(CleanName(oInFolder.Items(i).Subject))
+                End Select
+
+                ' The length is cut again because an appended sender name can exceed the limit,
+                ' and the other item types have not been cut yet.
+                If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
+                Status_Item.Text = x
+
+                ' A failed Size read still counts the item below, but adds no bytes.
+                On Error Resume Next
+                TotalBytes += oInFolder.Items(i).Size
+                On Error GoTo 0
+                TotalItems += 1
+
+                If chkExtractAttachments.Checked Then
+                    ' Document items are not counted, and which type name marks them depends on
+                    ' OutLookVersion.
+                    If (ItemType <> "DocumentItem" And OutLookVersion >= 9) Or (ItemType <> "OfficeDocumentItem" And OutLookVersion = 8) Then
+                        ' Resume Next stays active until the On Error GoTo 0 after this block.
+                        On Error Resume Next
+                        If oInFolder.Items(i).Attachments IsNot Nothing Then
+                            If oInFolder.Items(i).Attachments.Count > 0 Then
+                                TotalAttachments = TotalAttachments + oInFolder.Items(i).Attachments.Count
+                            End If
+                        End If
+                    End If
+                End If
+                On Error GoTo 0
+
+            Else
+                StatusMsg.Text = "Skipping item " & Format(i) & "/" & Format(oInFolder.Items.Count) & " in folder " & oInFolder.Name & "..."
+            End If
+            ' DoEvents lets a stop request clear bolAnalyzing before the check below.
+            System.Windows.Forms.Application.DoEvents()
+
+            ' On stop, the totals gathered so far are kept and only the status fields are cleared.
+            If bolAnalyzing = False Then
+                Status_Folder.Text = ""
+                Status_Item.Text = ""
+                Status_Attachment.Text = ""
+                Exit Sub
+
+            End If
+            ' During the scan, the current part of each label stays 0. For example, a TotalBytes
+            ' of 5,242,880 shows as "MB (0/5.00)".
+            LabelStatus2.Text = "Items (0/" & Format(TotalItems, "#,##0") & ")"
+            LabelStatus3.Text = "Attachments (0/" & Format(TotalAttachments, "#,##0") & ")"
+            LabelStatus4.Text = "MB (0/" & Format(TotalBytes / 1024 / 1024, "#,##0.00") & ")"
+            LabelStatus5.Text = "Access Failures (0/" & Format(TotalAccessDenied, "#,##0") & ")"
+        Next
+
+        Status_Folder.Text = ""
+        Status_Item.Text = ""
+        Status_Attachment.Text = ""
+
+        TotalFolders += oInFolder.Folders.Count
+        TotalFolders = CurrCheckedItems
+        LabelStatus1.Text = "Folders (0/" & Format(TotalFolders, "#,##0") & ")"
+
+        ' After the folder, the labels show the current counters against the totals.
+        LabelStatus2.Text = "Items (" & Format(CurrItem) & "/" & Format(TotalItems, "#,##0") & ")"
+        LabelStatus3.Text = "Attachments (" & Format(CurrAttachment) & "/" & Format(TotalAttachments, "#,##0") & ")"
+        LabelStatus4.Text = "MB (" & Format(CurrByte / 1024 / 1024, "#,##0.00") & "/" & Format(TotalBytes / 1024 / 1024, "#,##0.00") & ")"
+        LabelStatus5.Text = "Access Failures (" & Format(CurrAccessDenied, "#,##0") & "/" & Format(TotalAccessDenied, "#,##0") & ")"
+
+        Refresh()
+    End Sub
+
+
+End Class
