@@ -94,7 +94,8 @@ Public Class Crypto
 
                ' for a more detailed PasswordDeriveBytes. 
                ' http://msdn.microsoft.com/library/en-us/cpref/html/frlrfsystemsecuritycryptographypasswordderivebytesclasstopic.asp?frame=true
-               myKey = Hash.CryptDeriveKey("RC2", "MD5", KEYSIZE, SaltValue)
+               ' CryptDeriveKey is not supported everywhere; a 128-bit key derived from an MD5 hash is the hash itself.
+               myKey = MD5.Create().ComputeHash(Encoding.UTF8.GetBytes(Key))
 
                ' Return the new address
                Return myKey
@@ -104,6 +105,41 @@ Public Class Crypto
 #End Region
 	
 #Region " Methods "
+
+
+       ' Encrypt the text with 3DES and give back the cipher text as hex. 
+       ' The callers store the result as a string.
+       Public Function Encrypt(ByVal Text As String, ByVal Key As String, ByVal IV As String) As String
+           Dim Provider As New TripleDESCryptoServiceProvider
+           Dim PlainBytes() As Byte = Encoding.UTF8.GetBytes(Text)
+
+           Provider.BlockSize = BLOCKSIZE
+           Provider.KeySize = KEYSIZE
+           Provider.Key = GetKey(Key)
+           Provider.IV = Me(IV)
+
+           Return ByteToHex(Provider.CreateEncryptor().TransformFinalBlock(PlainBytes, 0, PlainBytes.Length))
+       End Function
+
+
+       ' Decrypt the hex cipher text made by Encrypt back to the text. 
+       ' A text that is not the cipher text of this key raises an error.
+       Public Function Decrypt(ByVal Text As String, ByVal Key As String, ByVal IV As String) As String
+           Dim Provider As New TripleDESCryptoServiceProvider
+           Dim CipherBytes() As Byte = HexToByte(Text)
+
+           ' nothing to decrypt.
+           If CipherBytes Is Nothing Then
+               Return ""
+           End If
+
+           Provider.BlockSize = BLOCKSIZE
+           Provider.KeySize = KEYSIZE
+           Provider.Key = GetKey(Key)
+           Provider.IV = Me(IV)
+
+           Return Encoding.UTF8.GetString(Provider.CreateDecryptor().TransformFinalBlock(CipherBytes, 0, CipherBytes.Length))
+       End Function
 
 
        ' Convert a hex string to a byte array. used by ENCRYPTION, DECRYPTION, Indexers
@@ -121,7 +157,7 @@ Public Class Crypto
                    ' Ascii codes you can form different HexCodes. you 
                    ' need 2 chars Ascii to represent 1 char.
                    lenght = CInt(HexInput.Length / 2)
-                   ReDim Bytes(lenght)
+                   ReDim Bytes(lenght - 1)
 
                    For count2 = 0 To lenght - 1
                        Bytes(count2) = Convert.ToByte(Mid(HexInput, count1, 2), 16)

@@ -160,6 +160,54 @@ Partial Public NotInheritable Class ThisApplication
         RemoveTopMenu()
         _tbArchivER.Delete()
     End Sub
+    ''' <summary>
+    ''' Connects to Outlook, checks the authorization and adds the menus and the toolbar to the
+    ''' active explorer. An unattended run (/an) opens frmMain, whose Load does the archiving.
+    ''' </summary>
+    Private Sub ThisApplication_Startup(ByVal sender As Object, ByVal e As EventArgs)
+        _AppOutlook = CType(Me.HostItemHost.GetHostObject(GetType(Outlook.Application), "Application"), Outlook.Application)
+        modArchivER._AppOutlook = _AppOutlook
+        oNameSpc = _AppOutlook.GetNamespace("MAPI")
+        strAppName = "ArchivER"
+        selectExplorers = _AppOutlook.Explorers
+        AddHandler selectExplorers.NewExplorer, AddressOf NewExplorer_Event
+        VerifyAuthorization()
+        AddToMenu(_AppOutlook.ActiveExplorer)
+        AddToolbar(_AppOutlook.ActiveExplorer)
+        If InStr(LCase(Command()), "/an") > 0 Then
+            Dim frmUseful As New frmMain
+            frmUseful.Show()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The "ArchivER" toolbar. Each button's Tag is what ButtonClick dispatches on.
+    ''' </summary>
+    Private Sub AddToolbar(ByVal inExplorer As Outlook.Explorer)
+        _tbArchivER = inExplorer.CommandBars.Add("ArchivER", MsoBarPosition.msoBarTop, False, True)
+        _tbbArchivERArchive = AddToolbarButton("Archive", "Archive", arrIcons(arrIcons.GetUpperBound(0)))
+        _tbbArchivERProperties = AddToolbarButton("Properties", "Settings", arrIcons(4))
+        _tbbArchivERView = AddToolbarButton("View", "View", arrIcons(0))
+        If boldebug Then
+            _tbbArchivERText = AddToolbarButton("Test", "Test", 1)
+            _tbbArchivERText2 = AddToolbarButton("FaceId# " & arrIcons(0), "0", arrIcons(0))
+        End If
+        _tbArchivER.Visible = True
+    End Sub
+
+    Private Function AddToolbarButton(ByVal strCaption As String, ByVal strTag As String, ByVal intFaceId As Integer) As Microsoft.Office.Core.CommandBarButton
+        Dim tbb As Microsoft.Office.Core.CommandBarButton
+        tbb = _tbArchivER.Controls.Add(ControlType:=Microsoft.Office.Core.MsoControlType.msoControlButton, Temporary:=True)
+        tbb.Caption = strCaption
+        tbb.Tag = strTag
+        tbb.Style = MsoButtonStyle.msoButtonIconAndCaption
+        tbb.FaceId = intFaceId
+        tbb.Visible = True
+        tbb.Enabled = True
+        AddHandler tbb.Click, AddressOf ButtonClick
+        Return tbb
+    End Function
+
     Private Sub NewExplorer_Event(ByVal new_Explorer As Outlook.Explorer)
         new_Explorer.Activate()
         ' Each new explorer starts without a toolbar reference. The earlier toolbar is not deleted

@@ -9,8 +9,6 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function GetWindowLong Lib "User32" Alias "GetWindowLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer) As Integer
-    Private Declare Function SetWindowLong Lib "User32" Alias "SetWindowLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
 
     ''' <summary>
     ''' Appends one row per item to the open extended output file: the quoted file path, the CDO

@@ -212,4 +212,192 @@ Partial Public Class frmMain
     End Sub
 
 
+    ''' <summary>
+    ''' Saves one folder's items in the date range, or all of them when bolArchiveAll is set, under
+    ''' the archive directory in a path made from the folder's own path, named as AnalyzeSubFolders
+    ''' names them. It returns at once, or after the current item, once bolArchiving is cleared or
+    ''' intMaxItems items have been archived.
+    ''' </summary>
+    Public Sub ExportSubFolders(ByVal strInArchiveDirectory As String, ByRef oInFolder As Outlook.MAPIFolder)
+        Dim i As Long
+        Dim j As Long
+        Dim x As String
+        Dim ItemType As String
+        Dim oInItem As Object
+        Dim SenderName As String
+        Dim strFolderPath As String
+        Dim strFileName As String
+        Dim lngFileType As Long
+        Dim dItemDate As Date
+        Dim bolWillArchive As Boolean
+
+        'make sure archive is still checked
+        If bolArchiving = False Then Exit Sub
+        If intMaxItems > 0 And CurrItem >= intMaxItems Then Exit Sub
+
+        CurrFolder += 1
+        ' Each part of the folder's path becomes one directory, e.g. "\\Personal Folders\Inbox"
+        ' gives "<archive>\Personal Folders\Inbox".
+        strFolderPath = strInArchiveDirectory
+        For Each x In Split(Mid(oInFolder.FolderPath, 3), "\")
+            strFolderPath = strFolderPath & "\" & CleanName(x)
+        Next
+        strFolderPath = CleanPath(strFolderPath)
+        If Not My.Computer.FileSystem.DirectoryExists(strFolderPath) Then
+            My.Computer.FileSystem.CreateDirectory(strFolderPath)
+        End If
+
+        Status_Folder.Text = oInFolder.FolderPath
+
+        ' Backwards, so that deleting an archived item does not move the ones still to come.
+        For i = oInFolder.Items.Count To 1 Step -1
+            On Error Resume Next
+            Err.Clear()
+            oInItem = Nothing
+            oInItem = oInFolder.Items(i)
+            ItemType = TypeName(oInItem)
+
+            ' The same dates as AnalyzeSubFolders: mail is received, appointments start, the rest
+            ' are created.
+            dItemDate = Nothing
+            Select Case ItemType
+                Case "MailItem"
+                    dItemDate = oInItem.ReceivedTime
+                Case "AppointmentItem"
+                    dItemDate = oInItem.Start
+                Case Else
+                    dItemDate = oInItem.CreationTime
+            End Select
+            If bolArchiveAll Then
+                Err.Clear()
+                CurrByte += oInItem.Size
+                bolWillArchive = True
+            Else
+                bolWillArchive = (dItemDate >= DateTimePicker1.Value) And (dItemDate <= DateTimePicker2.Value)
+                If bolWillArchive Then CurrByte += oInItem.Size
+            End If
+
+            If Err.Number <> 0 Then
+                bolWillArchive = False
+                WriteLog("Error: Could not process/access " & ItemType & " Item " & oInItem.Subject & ".  " & Err.Description)
+                CurrAccessDenied += 1
+            End If
+            On Error GoTo 0
+
+            If bolWillArchive Then
+                StatusMsg.Text = "Archiving item " & Format(i) & "/" & Format(oInFolder.Items.Count) & " in folder " & oInFolder.Name & "..."
+                Select Case ItemType
+                    Case "MailItem"
+                        If oInItem.ConversationTopic <> "" Then
+                            x = Trim(CleanName(oInItem.ConversationTopic))
+                        Else
+                            x = Trim(CleanName(oInItem.Subject))
+                        End If
+                        If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
+
+                        If chkIncludeSenderName1.Checked Then
+                            On Error Resume Next
+                            SenderName = oInItem.SenderName
+                            On Error GoTo 0
+                            If CleanName(SenderName) <> "" Then
+                                If chkIncludeSenderName2.Checked Then
+                                    x = CleanName(SenderName) & " [" & x & "]"
+                                Else
+                                    x = x & " [" & CleanName(SenderName) & "]"
+                                End If
+                            End If
+                        End If
+                    Case "ContactItem"
+                        x = Trim(CleanName(oInItem.FullName))
+                    Case Else
+                        x = Trim(CleanName(oInItem.Subject))
+                End Select
+                If x = "" Then x = "(No Subject)"
+                If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
+                Status_Item.Text = x
+
+                ' Contacts and appointments as vCard and vCal get no suffix here, so that
+                ' ExportThisFile adds theirs.
+                lngFileType = intFileSaveType
+                strFileName = strFolderPath & "\" & x & strSuffix
+                If chkVCardCal.Checked And ItemType = "ContactItem" Then
+                    lngFileType = Outlook.OlSaveAsType.olVCard
+                    strFileName = strFolderPath & "\" & x
+                ElseIf chkVCardCal.Checked And ItemType = "AppointmentItem" Then
+                    lngFileType = Outlook.OlSaveAsType.olVCal
+                    strFileName = strFolderPath & "\" & x
+                End If
+
+                ExportThisFile(oInItem, strFileName, lngFileType, dItemDate)
+                If My.Computer.FileSystem.FileExists(strFileName) Then
+                    WriteLog("Success: Saved [" & Mid(strFileName, intArchDirLen) & "].")
+                    CurrItem += 1
+                    If bolShowExportedFile(lngFileType) Then MyStart(strFileName, "")
+                Else
+                    WriteLog("Error: Could not save [" & Mid(strFileName, intArchDirLen) & "].")
+                    CurrAccessDenied += 1
+                End If
+
+                ' Attachments are saved beside the item as "<item> - <attachment name>", and are
+                ' removed from the item only when each of them was saved.
+                If chkExtractAttachments.Checked And ItemType <> "DocumentItem" And My.Computer.FileSystem.FileExists(strFileName) Then
+                    bolWillArchive = True
+                    For j = 1 To oInItem.Attachments.Count
+                        x = FileNameOnly(strFileName) & " - " & CleanName(oInItem.Attachments(j).FileName)
+                        Status_Attachment.Text = oInItem.Attachments(j).FileName
+                        ExportThisFile(oInItem.Attachments(j), x, intFileSaveType, dItemDate)
+                        If My.Computer.FileSystem.FileExists(x) Then
+                            WriteLog("Success: Saved [" & Mid(x, intArchDirLen) & "].")
+                            CurrAttachment += 1
+                        Else
+                            WriteLog("Error: Could not save [" & Mid(x, intArchDirLen) & "].")
+                            CurrAccessDenied += 1
+                            bolWillArchive = False
+                        End If
+                    Next
+                    If chkDeleteAttachments.Checked And bolWillArchive Then
+                        For j = oInItem.Attachments.Count To 1 Step -1
+                            oInItem.Attachments(j).Delete()
+                        Next
+                    End If
+                End If
+
+                If chkDeleteMsg1.Checked And My.Computer.FileSystem.FileExists(strFileName) Then
+                    oInItem.Delete()
+                    WriteLog("Deleted: " & ItemType & " Item [" & Status_Item.Text & "] from " & oInFolder.FolderPath & ".")
+                End If
+            Else
+                StatusMsg.Text = "Skipping item " & Format(i) & "/" & Format(oInFolder.Items.Count) & " in folder " & oInFolder.Name & "..."
+            End If
+
+            ' Maximum grows first because setting Value above Maximum throws.
+            ToolStripProgressBar1.Maximum = Math.Max(ToolStripProgressBar1.Maximum, CurrItem)
+            ToolStripProgressBar1.Value = CurrItem
+            ProgressBar1.Maximum = Math.Max(ProgressBar1.Maximum, CurrFolder)
+            ProgressBar1.Value = CurrFolder
+            ProgressBar2.Maximum = Math.Max(ProgressBar2.Maximum, CurrItem)
+            ProgressBar2.Value = CurrItem
+            ProgressBar3.Maximum = Math.Max(ProgressBar3.Maximum, CurrAttachment)
+            ProgressBar3.Value = CurrAttachment
+            ProgressBar4.Maximum = Math.Max(ProgressBar4.Maximum, CInt(CurrByte / 1024 / 1024))
+            ProgressBar4.Value = CInt(CurrByte / 1024 / 1024)
+            ProgressBar5.Maximum = Math.Max(ProgressBar5.Maximum, CurrAccessDenied)
+            ProgressBar5.Value = CurrAccessDenied
+            LabelStatus1.Text = "Folders (" & Format(CurrFolder, "#,##0") & "/" & Format(TotalFolders, "#,##0") & ")"
+            LabelStatus2.Text = "Items (" & Format(CurrItem, "#,##0") & "/" & Format(TotalItems, "#,##0") & ")"
+            LabelStatus3.Text = "Attachments (" & Format(CurrAttachment, "#,##0") & "/" & Format(TotalAttachments, "#,##0") & ")"
+            LabelStatus4.Text = "MB (" & Format(CurrByte / 1024 / 1024, "#,##0.00") & "/" & Format(TotalBytes / 1024 / 1024, "#,##0.00") & ")"
+            LabelStatus5.Text = "Access Failures (" & Format(CurrAccessDenied, "#,##0") & "/" & Format(TotalAccessDenied, "#,##0") & ")"
+
+            ' DoEvents lets a stop request clear bolArchiving before the check below.
+            System.Windows.Forms.Application.DoEvents()
+            If bolArchiving = False Or (intMaxItems > 0 And CurrItem >= intMaxItems) Then Exit For
+        Next
+
+        Status_Folder.Text = ""
+        Status_Item.Text = ""
+        Status_Attachment.Text = ""
+        Refresh()
+    End Sub
+
 End Class

@@ -140,12 +140,14 @@ Partial Public Class frmMain
     ''' </summary>
     Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Long, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Int32) As Int32
     Private Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal lpvDest As Byte, ByVal lpvSource As Byte, ByVal cbCopy As Int32)
-    Private Declare Function GetWindowLong Lib "User32" Alias "GetWindowLongA" (ByVal hwnd As Int32, ByVal nIndex As Int32) As Int32
-    ''' <summary>
-    ''' SetWindowLong returns the previous value at nIndex, so the old style can be kept and written
-    ''' back later.
-    ''' </summary>
-    Private Declare Function SetWindowLong Lib "User32" Alias "SetWindowLongA" (ByVal hwnd As Int32, ByVal nIndex As Int32, ByVal dwNewLong As Int32) As Int32
+    ' GetWindowLong and SetWindowLong come from the Win32 stand-in; SetWindowLong returns the
+    ' previous value at nIndex, so the old style can be kept and written back later.
+
+    ' Tab indexes for SelectedTab.
+    Public Enum Tabs
+        Archive = 0
+        Settings = 2
+    End Enum
 
 #End Region
 

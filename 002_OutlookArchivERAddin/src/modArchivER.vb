@@ -47,7 +47,7 @@ Module modArchivER
 
         Dim RetVal As Long
 
-        RetVal = InStr(Instring, Chr$(0))
+        RetVal = InStr(Instring, Chr(0))
 
         If RetVal > 0 Then
             RemNull = Left$(Instring, RetVal - 1)

@@ -378,9 +378,9 @@ Module modINIFunctions
 
         Dim mystring As String, myint As Long
 
-        mystring = StrDup(255, Chr$(0))
+        mystring = StrDup(255, Chr(0))
         myint = GetWindowsDirectory(mystring, Len(mystring))
-        WindowsPath = Mid(mystring, 1, InStr(mystring, Chr$(0)) - 1)
+        WindowsPath = Mid(mystring, 1, InStr(mystring, Chr(0)) - 1)
 
     End Function
 
@@ -394,7 +394,7 @@ Module modINIFunctions
         Dim mystring As String, myint As Long
 
         'Populate cstring variable
-        mystring = StrDup(255, Chr$(0))
+        mystring = StrDup(255, Chr(0))
         myint = GetSystemDirectory(mystring, Len(mystring))
         'Return Value
         WindowsSystemPath = mystring.Remove(mystring.IndexOf(Chr(0)))
