@@ -4,7 +4,12 @@
 ' explorer's command bars. Closing the window, or Quit, shuts the add-in down.
 Public Module Host
 
+    ''' <summary>As the VSTO runtime does, the add-in runs in an application domain of its own.</summary>
     Public Sub Main()
+        AppDomain.CreateDomain("OutlookArchivERAddin", Nothing, AppDomain.CurrentDomain.SetupInformation).DoCallBack(AddressOf Run)
+    End Sub
+
+    Private Sub Run()
         System.Windows.Forms.Application.Run(Start(Environment.GetEnvironmentVariable("OUTLOOK_MAILBOX")))
     End Sub
 

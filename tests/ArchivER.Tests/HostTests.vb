@@ -1,0 +1,70 @@
+Imports OutlookArchivERAddin
+
+''' <summary>The add-in as the Outlook host stand-in starts it.</summary>
+Public Class HostTests
+
+    <Fact>
+    Public Sub StartAddsTheMenuEntriesAndTheToolbar()
+        TestHost.ClearSettings()
+        Dim objWindow = TestHost.Start(TestHost.MakeMailbox())
+        Try
+            Assert.NotNull(TestHost.Find(objWindow, "&File", "Arc&hive to Files..."))
+            Assert.NotNull(TestHost.Find(objWindow, "&View", "Arc&hived Files..."))
+            Assert.NotNull(TestHost.Find(objWindow, "&Tools", "Arc&hivER Properties..."))
+            Assert.NotNull(TestHost.Find(objWindow, "&Help", "About CALLEMEX Arc&hivER..."))
+            Assert.Equal({"Archive", "Properties", "View"}, TestHost.Ui(Function() objWindow.Explorer.CommandBars("ArchivER").Controls.Cast(Of Microsoft.Office.Core.CommandBarControl)().Select(Function(c) c.Caption).ToArray()))
+            Assert.Equal("ArchivER", strAppName)
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheExplorerRemovesTheEntries()
+        TestHost.ClearSettings()
+        Dim objWindow = TestHost.Start(TestHost.MakeMailbox())
+        TestHost.Close(objWindow)
+        Dim objBars As Microsoft.Office.Core.CommandBars = objWindow.Explorer.CommandBars
+        Assert.Null(objBars("ArchivER"))
+        Dim colCaptions = objBars.ActiveMenuBar.Controls.Cast(Of Microsoft.Office.Core.CommandBarPopup)().SelectMany(Function(p) p.Controls.Cast(Of Microsoft.Office.Core.CommandBarControl)()).Select(Function(c) c.Caption)
+        Assert.DoesNotContain("Arc&hive to Files...", colCaptions)
+        Assert.DoesNotContain("Arc&hived Files...", colCaptions)
+        Assert.DoesNotContain("Arc&hivER Properties...", colCaptions)
+        Assert.DoesNotContain("About CALLEMEX Arc&hivER...", colCaptions)
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheProductBox()
+        TestHost.ClearSettings()
+        Dim objWindow = TestHost.Start(TestHost.MakeMailbox())
+        Dim strShown As String = Nothing
+        Try
+            TestHost.WhenShown(Of AboutBox1)(Sub(frmAbout)
+                                                 strShown = String.Join("|", frmAbout.Controls.OfType(Of Label)().Select(Function(l) l.Text))
+                                                 frmAbout.Close()
+                                             End Sub)
+            TestHost.Click(objWindow, "&Help", "About CALLEMEX Arc&hivER...")
+            Assert.Equal("ArchivER|Version 3.0.0.0|CALLEMEX|Copyright © CALLEMEX", strShown)
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ViewStartsExplorerOnTheArchiveFolder()
+        TestHost.ClearSettings()
+        Dim objWindow = TestHost.Start(TestHost.MakeMailbox())
+        Dim strArchive As String = TestHost.NewFolder()
+        Try
+            SaveSetting("ArchivER", "Settings", "Location", strArchive)
+            TestHost.Click(objWindow, "View")
+            Assert.Contains("Explorer.exe /e, " & strArchive, TestHost.StandInLog())
+            File.Delete(Environment.GetEnvironmentVariable("STANDIN_LOG"))
+            TestHost.Click(objWindow, "&View", "Arc&hived Files...")
+            Assert.Contains("Explorer.exe /e, " & strArchive, TestHost.StandInLog())
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,158 @@
+Imports OutlookArchivERAddin
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs every window on one thread with its own message loop, starts the Outlook host stand-in
+''' in this process or as its own process, and makes the mailboxes the tests read.
+''' </summary>
+Public NotInheritable Class TestHost
+
+    Private Shared objInvoker As Form
+
+    Shared Sub New()
+        Dim objReady As New Threading.ManualResetEvent(False)
+        Dim frmInvoker As Form = Nothing
+        ' The thread must not touch this class's fields while this constructor runs.
+        Dim objThread As New Threading.Thread(Sub()
+                                                  frmInvoker = New Form()
+                                                  Dim hwnd As IntPtr = frmInvoker.Handle
+                                                  objReady.Set()
+                                                  System.Windows.Forms.Application.Run()
+                                              End Sub)
+        objThread.SetApartmentState(Threading.ApartmentState.STA)
+        objThread.IsBackground = True
+        objThread.Start()
+        objReady.WaitOne()
+        objInvoker = frmInvoker
+        Environment.SetEnvironmentVariable("MONO_IOMAP", "all")
+        Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/bin")) & ":" & Environment.GetEnvironmentVariable("PATH"))
+    End Sub
+
+    Public Shared Function Ui(Of T)(ByVal f As Func(Of T)) As T
+        Return CType(objInvoker.Invoke(f), T)
+    End Function
+
+    Public Shared Sub Ui(ByVal a As Action)
+        objInvoker.Invoke(a)
+    End Sub
+
+    ''' <summary>Once a window of type T opens (a modal one too), hands it to the action.</summary>
+    Public Shared Sub WhenShown(Of T As Form)(ByVal a As Action(Of T))
+        Ui(Sub()
+               Dim tmrWait As New Timer With {.Interval = 100}
+               AddHandler tmrWait.Tick, Sub()
+                                            Dim frmFound As T = System.Windows.Forms.Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                            If frmFound IsNot Nothing AndAlso frmFound.Visible Then
+                                                tmrWait.Stop()
+                                                a(frmFound)
+                                            End If
+                                        End Sub
+               tmrWait.Start()
+           End Sub)
+    End Sub
+
+    ''' <summary>A new temporary folder; STANDIN_LOG names a file in it.</summary>
+    Public Shared Function NewFolder() As String
+        Dim strPath As String = Path.Combine(Path.GetTempPath(), "archiver-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(strPath)
+        Environment.SetEnvironmentVariable("STANDIN_LOG", Path.Combine(strPath, "standin.log"))
+        Return strPath
+    End Function
+
+    Public Shared Function StandInLog() As String
+        Dim strLog As String = Environment.GetEnvironmentVariable("STANDIN_LOG")
+        For i As Integer = 1 To 50
+            If File.Exists(strLog) Then Return File.ReadAllText(strLog)
+            Threading.Thread.Sleep(100)
+        Next
+        Return ""
+    End Function
+
+    ''' <summary>Two stores, nested folders, items of several types and dates, an attachment.</summary>
+    Public Shared Function MakeMailbox() As String
+        Dim strBox As String = Path.Combine(NewFolder(), "mailbox")
+        Item(strBox, "Personal Folders/Inbox/0001.item", "MailItem", "Subject: Quarterly report", "SenderName: Doe, John", "ReceivedTime: 2026-03-02 09:15", "TransportMessageHeaders: Received: from mail.example.org")
+        File.WriteAllText(Path.Combine(strBox, "Personal Folders/Inbox/0001.item.attachments/report.txt"), "1 2 3")
+        Item(strBox, "Personal Folders/Inbox/0002.item", "MailItem", "Subject: Lunch?", "SenderName: Roe, Jane", "ReceivedTime: 2020-05-10 12:00")
+        Item(strBox, "Personal Folders/Inbox/Projects/0001.item", "PostItem", "Subject: Project notes", "CreationTime: 2026-04-01 08:00")
+        Item(strBox, "Personal Folders/Calendar/0001.item", "AppointmentItem", "Subject: Team meeting", "Start: 2026-06-01 10:00", "End: 2026-06-01 11:00")
+        File.WriteAllText(Path.Combine(strBox, "Personal Folders/Calendar/.folder"), "DefaultItemType: 1")
+        Item(strBox, "Personal Folders/Deleted Items/0001.item", "MailItem", "Subject: Trash", "ReceivedTime: 2026-07-01 10:00")
+        Item(strBox, "Archive Folders/Old Mail/0001.item", "MailItem", "Subject: Old news", "ReceivedTime: 2026-01-05 10:00")
+        Environment.SetEnvironmentVariable("OUTLOOK_MAILBOX", strBox)
+        Return strBox
+    End Function
+
+    Private Shared Sub Item(ByVal strBox As String, ByVal strFile As String, ByVal strType As String, ByVal ParamArray arrHeaders() As String)
+        Dim strPath As String = Path.Combine(strBox, strFile)
+        Directory.CreateDirectory(Path.GetDirectoryName(strPath))
+        Directory.CreateDirectory(strPath & ".attachments")
+        File.WriteAllText(strPath, "Type: " & strType & vbLf & String.Join(vbLf, arrHeaders) & vbLf & vbLf & "Body of " & strFile & vbLf)
+    End Sub
+
+    ''' <summary>Saved settings are cleared, so that each start begins from the defaults.</summary>
+    Public Shared Sub ClearSettings()
+        Try
+            DeleteSetting("ArchivER")
+        Catch ex As ArgumentException
+        End Try
+    End Sub
+
+    ''' <summary>Starts the host stand-in in this process and shows its explorer window.</summary>
+    Public Shared Function Start(ByVal strBox As String) As OutlookHost.ExplorerWindow
+        GetType(frmMain).Assembly.GetType("OutlookArchivERAddin.Globals").GetField("_ThisApplication", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Return Ui(Function()
+                      Dim objWindow As OutlookHost.ExplorerWindow = OutlookHost.Host.Start(strBox)
+                      objWindow.Show()
+                      Return objWindow
+                  End Function)
+    End Function
+
+    ''' <summary>Closes the add-in's forms, then the explorer window.</summary>
+    Public Shared Sub Close(ByVal objWindow As OutlookHost.ExplorerWindow)
+        Ui(Sub()
+               For Each frmOpen As frmMain In System.Windows.Forms.Application.OpenForms.OfType(Of frmMain)().ToList()
+                   frmOpen.Close()
+               Next
+               objWindow.Close()
+           End Sub)
+    End Sub
+
+    ''' <summary>Clicks the entry of the explorer's menu or toolbar with that text path.</summary>
+    Public Shared Sub Click(ByVal objWindow As OutlookHost.ExplorerWindow, ByVal ParamArray arrPath() As String)
+        Ui(Sub() Find(objWindow, arrPath).PerformClick())
+    End Sub
+
+    Public Shared Function Find(ByVal objWindow As OutlookHost.ExplorerWindow, ByVal ParamArray arrPath() As String) As ToolStripItem
+        Return Ui(Function()
+                      Dim colStrips As IEnumerable(Of ToolStrip) = objWindow.Controls.OfType(Of MenuStrip)().Cast(Of ToolStrip)().Concat(objWindow.Controls.OfType(Of FlowLayoutPanel)().First().Controls.OfType(Of ToolStrip)())
+                      Dim colItems As IEnumerable(Of ToolStripItem) = colStrips.SelectMany(Function(ts) ts.Items.Cast(Of ToolStripItem)())
+                      Dim tsItem As ToolStripItem = Nothing
+                      For Each strText As String In arrPath
+                          tsItem = colItems.FirstOrDefault(Function(i) i.Text = strText)
+                          If tsItem Is Nothing Then Return Nothing
+                          If TypeOf tsItem Is ToolStripMenuItem Then colItems = CType(tsItem, ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)()
+                      Next
+                      Return tsItem
+                  End Function)
+    End Function
+
+    Public Shared Function OpenForm() As frmMain
+        Return Ui(Function() System.Windows.Forms.Application.OpenForms.OfType(Of frmMain)().LastOrDefault())
+    End Function
+
+    ''' <summary>Runs the host stand-in as its own process, as the README's start does.</summary>
+    Public Shared Function RunHost(ByVal strArgs As String) As Integer
+        Dim objStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "OutlookHost.exe") & """ " & strArgs)
+        objStart.UseShellExecute = False
+        Using objProcess As Process = Process.Start(objStart)
+            If Not objProcess.WaitForExit(120000) Then
+                objProcess.Kill()
+                Throw New TimeoutException("The host did not end: " & strArgs)
+            End If
+            Return objProcess.ExitCode
+        End Using
+    End Function
+
+End Class
