@@ -238,8 +238,8 @@ Partial Public Class frmMain
 
         Me.TabControl1.SelectTab(0)
 
-        ' MaxDate is raised to the current moment before Value is assigned, so setting
-        ' DateTimePicker2 to Now stays within range.
+        ' MaxDate is raised to the current moment before Value is assigned. DateTimePicker2 then
+        ' takes its MaxDate, as a later Now could already be past it.
         DateTimePicker1.MaxDate = Now
         DateTimePicker2.MaxDate = Now
 
@@ -249,7 +249,7 @@ Partial Public Class frmMain
             Me.DateTimePicker1.Value = DateSerial(Year(Now), 1, 1)
         End If
 
-        Me.DateTimePicker2.Value = Now
+        Me.DateTimePicker2.Value = DateTimePicker2.MaxDate
 
         LoadOutlookFolders()
         ' Assigning the picker values above raised ValueChanged, which set bolDateSelected. It is

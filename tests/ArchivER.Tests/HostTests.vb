@@ -58,10 +58,10 @@ Public Class HostTests
         Try
             SaveSetting("ArchivER", "Settings", "Location", strArchive)
             TestHost.Click(objWindow, "View")
-            Assert.Contains("Explorer.exe /e, " & strArchive, TestHost.StandInLog())
+            Assert.True(TestHost.StandInSaid("Explorer.exe /e, " & strArchive))
             File.Delete(Environment.GetEnvironmentVariable("STANDIN_LOG"))
             TestHost.Click(objWindow, "&View", "Arc&hived Files...")
-            Assert.Contains("Explorer.exe /e, " & strArchive, TestHost.StandInLog())
+            Assert.True(TestHost.StandInSaid("Explorer.exe /e, " & strArchive))
         Finally
             TestHost.Close(objWindow)
         End Try

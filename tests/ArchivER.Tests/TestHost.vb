@@ -26,7 +26,7 @@ Public NotInheritable Class TestHost
         objReady.WaitOne()
         objInvoker = frmInvoker
         Environment.SetEnvironmentVariable("MONO_IOMAP", "all")
-        Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/bin")) & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/shell")) & ":" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
     Public Shared Function Ui(Of T)(ByVal f As Func(Of T)) As T
@@ -60,26 +60,31 @@ Public NotInheritable Class TestHost
         Return strPath
     End Function
 
-    Public Shared Function StandInLog() As String
+    ''' <summary>Whether a stand-in of stubs/shell said the text, within 10 seconds.</summary>
+    Public Shared Function StandInSaid(ByVal strText As String) As Boolean
         Dim strLog As String = Environment.GetEnvironmentVariable("STANDIN_LOG")
-        For i As Integer = 1 To 50
-            If File.Exists(strLog) Then Return File.ReadAllText(strLog)
+        For i As Integer = 1 To 100
+            If File.Exists(strLog) AndAlso File.ReadAllText(strLog).Contains(strText) Then Return True
             Threading.Thread.Sleep(100)
         Next
-        Return ""
+        Return False
     End Function
 
     ''' <summary>Two stores, nested folders, items of several types and dates, an attachment.</summary>
     Public Shared Function MakeMailbox() As String
         Dim strBox As String = Path.Combine(NewFolder(), "mailbox")
-        Item(strBox, "Personal Folders/Inbox/0001.item", "MailItem", "Subject: Quarterly report", "SenderName: Doe, John", "ReceivedTime: 2026-03-02 09:15", "TransportMessageHeaders: Received: from mail.example.org")
+        Dim strRecent As String = Format(Now.AddDays(-1), "yyyy-MM-dd HH:mm")
+        Item(strBox, "Personal Folders/Inbox/0001.item", "MailItem", "Subject: Quarterly report", "SenderName: Doe, John", "ReceivedTime: " & strRecent, "TransportMessageHeaders: Received: from mail.example.org")
         File.WriteAllText(Path.Combine(strBox, "Personal Folders/Inbox/0001.item.attachments/report.txt"), "1 2 3")
-        Item(strBox, "Personal Folders/Inbox/0002.item", "MailItem", "Subject: Lunch?", "SenderName: Roe, Jane", "ReceivedTime: 2020-05-10 12:00")
-        Item(strBox, "Personal Folders/Inbox/Projects/0001.item", "PostItem", "Subject: Project notes", "CreationTime: 2026-04-01 08:00")
-        Item(strBox, "Personal Folders/Calendar/0001.item", "AppointmentItem", "Subject: Team meeting", "Start: 2026-06-01 10:00", "End: 2026-06-01 11:00")
+        Item(strBox, "Personal Folders/Inbox/0002.item", "MailItem", "Subject: Lunch?", "SenderName: Roe, Jane", "ReceivedTime: 2001-05-10 12:00")
+        Item(strBox, "Personal Folders/Inbox/Projects/0001.item", "PostItem", "Subject: Project notes", "CreationTime: " & strRecent)
+        Item(strBox, "Personal Folders/Calendar/0001.item", "AppointmentItem", "Subject: Team meeting", "Start: " & strRecent, "Location: Room 1")
         File.WriteAllText(Path.Combine(strBox, "Personal Folders/Calendar/.folder"), "DefaultItemType: 1")
-        Item(strBox, "Personal Folders/Deleted Items/0001.item", "MailItem", "Subject: Trash", "ReceivedTime: 2026-07-01 10:00")
-        Item(strBox, "Archive Folders/Old Mail/0001.item", "MailItem", "Subject: Old news", "ReceivedTime: 2026-01-05 10:00")
+        Item(strBox, "Personal Folders/Contacts/0001.item", "ContactItem", "FullName: John Doe", "Email1Address: john@example.org", "CreationTime: " & strRecent)
+        File.WriteAllText(Path.Combine(strBox, "Personal Folders/Contacts/.folder"), "DefaultItemType: 2")
+        Item(strBox, "Personal Folders/Deleted Items/0001.item", "MailItem", "Subject: Trash", "ReceivedTime: " & strRecent)
+        Item(strBox, "Archive Folders/Old Mail/0001.item", "MailItem", "Subject: Old news", "ReceivedTime: 2001-01-05 10:00")
+        Item(strBox, "Public Folders/All Public Folders/0001.item", "PostItem", "Subject: Notice", "CreationTime: " & strRecent)
         Environment.SetEnvironmentVariable("OUTLOOK_MAILBOX", strBox)
         Return strBox
     End Function

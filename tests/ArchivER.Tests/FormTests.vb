@@ -1,0 +1,169 @@
+Imports OutlookArchivERAddin
+
+''' <summary>frmMain as the explorer's toolbar and menus open it on the mailbox.</summary>
+Public Class FormTests
+
+    Private Shared Function OpenFromToolbar(ByVal strButton As String, ByRef objWindow As OutlookHost.ExplorerWindow) As frmMain
+        TestHost.ClearSettings()
+        Dim strBox As String = TestHost.MakeMailbox()
+        Dim strArchive As String = Path.Combine(Path.GetDirectoryName(strBox), "archive")
+        Directory.CreateDirectory(strArchive)
+        SaveSetting("ArchivER", "Settings", "Location", strArchive)
+        objWindow = TestHost.Start(strBox)
+        TestHost.Click(objWindow, strButton)
+        Return TestHost.OpenForm()
+    End Function
+
+    Private Shared Function Node(ByVal frm As frmMain, ByVal strPath As String) As TreeNode
+        Return TestHost.Ui(Function() AllNodes(frm.TreeView1.Nodes).FirstOrDefault(Function(n) n.FullPath = strPath))
+    End Function
+
+    Private Shared Function AllNodes(ByVal colNodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        Return colNodes.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
+    End Function
+
+    <Fact>
+    Public Sub SelectionTabLoadsTheStoresAndFolders()
+        Dim objWindow As OutlookHost.ExplorerWindow = Nothing
+        Dim frm As frmMain = OpenFromToolbar("Archive", objWindow)
+        Try
+            Assert.Equal(0, TestHost.Ui(Function() frm.TabControl1.SelectedIndex))
+            Assert.Equal({"Archive Folders", "Personal Folders"}, TestHost.Ui(Function() frm.TreeView1.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray()))
+            Assert.Equal({"Calendar", "Contacts", "Deleted Items", "Inbox"}, TestHost.Ui(Function() frm.TreeView1.Nodes(1).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray()))
+            Assert.Equal(11, Node(frm, "Personal Folders").ImageIndex)
+            Assert.Equal(7, Node(frm, "Personal Folders\Inbox").ImageIndex)
+            Assert.Equal(6, Node(frm, "Personal Folders\Deleted Items").ImageIndex)
+            Assert.Equal(1, Node(frm, "Personal Folders\Calendar").ImageIndex)
+            Assert.Equal(2, Node(frm, "Personal Folders\Contacts").ImageIndex)
+
+            ' Public Folders only with its checkbox.
+            TestHost.Ui(Sub()
+                            frm.chkEnablePublicFolders.Checked = True
+                            frm.Command1.PerformClick()
+                        End Sub)
+            Assert.NotNull(Node(frm, "Public Folders"))
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TreeMenuExpandsSelectsDeselectsAndReloads()
+        Dim objWindow As OutlookHost.ExplorerWindow = Nothing
+        Dim frm As frmMain = OpenFromToolbar("Archive", objWindow)
+        Try
+            Assert.Empty(Node(frm, "Personal Folders\Inbox").Nodes)
+            ' A double-click on a folder with no subfolders shown loads them.
+            TestHost.Ui(Sub()
+                            frm.TreeView1.SelectedNode = Node(frm, "Personal Folders\Inbox")
+                            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {EventArgs.Empty})
+                        End Sub)
+            Assert.NotNull(Node(frm, "Personal Folders\Inbox\Projects"))
+
+            TestHost.Ui(Sub()
+                            frm.TreeView1.SelectedNode = Node(frm, "Personal Folders")
+                            frm.Text1ToolStripMenuItem.PerformClick()
+                            frm.SelectAllToolStripMenuItem.PerformClick()
+                        End Sub)
+            Assert.True(Node(frm, "Personal Folders\Inbox\Projects").Checked)
+            Assert.True(Node(frm, "Personal Folders\Calendar").Checked)
+            Assert.Contains("Ready", TestHost.Ui(Function() frm.StatusStrip1.Items(2).Text))
+
+            TestHost.Ui(Sub() frm.DeSelectAllToolStripMenuItem.PerformClick())
+            Assert.False(AllNodes(frm.TreeView1.Nodes).Any(Function(n) n.Checked))
+
+            ' With Auto Recurse, checking a folder checks its subfolders.
+            TestHost.Ui(Sub()
+                            frm.chkRecurseFolders.Checked = True
+                            Dim tnInbox As TreeNode = Node(frm, "Personal Folders\Inbox")
+                            tnInbox.Checked = True
+                            GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {New TreeNodeMouseClickEventArgs(tnInbox, MouseButtons.Left, 1, 0, 0)})
+                        End Sub)
+            Assert.True(Node(frm, "Personal Folders\Inbox\Projects").Checked)
+
+            TestHost.Ui(Sub() frm.RefreshToolStripMenuItem.PerformClick())
+            Assert.Null(Node(frm, "Personal Folders\Inbox\Projects"))
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnalyzeCountsTheCheckedFoldersInTheDateRange()
+        Dim objWindow As OutlookHost.ExplorerWindow = Nothing
+        Dim frm As frmMain = OpenFromToolbar("Archive", objWindow)
+        Try
+            TestHost.Ui(Sub()
+                            frm.TreeView1.SelectedNode = Node(frm, "Personal Folders\Inbox")
+                            frm.Text1ToolStripMenuItem.PerformClick()
+                            frm.SelectAllToolStripMenuItem.PerformClick()
+                            frm.Command2.PerformClick()
+                        End Sub)
+            Assert.Equal("Folders (0/2)", TestHost.Ui(Function() frm.LabelStatus1.Text))
+            Assert.Equal("Items (0/2)", TestHost.Ui(Function() frm.LabelStatus2.Text))
+            Assert.Equal("Attachments (0/1)", TestHost.Ui(Function() frm.LabelStatus3.Text))
+            Assert.Equal("Access Failures (0/0)", TestHost.Ui(Function() frm.LabelStatus5.Text))
+            Assert.Equal(1, TestHost.Ui(Function() frm.TabControl1.SelectedIndex))
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreSavedOnCloseAndRestoredAndItsButtonsWork()
+        Dim objWindow As OutlookHost.ExplorerWindow = Nothing
+        Dim frm As frmMain = OpenFromToolbar("Properties", objWindow)
+        Dim strArchive As String = GetSetting("ArchivER", "Settings", "Location", "")
+        Dim strAbout As String = Nothing
+        Try
+            Assert.Equal(2, TestHost.Ui(Function() frm.TabControl1.SelectedIndex))
+            Assert.Equal(strArchive, TestHost.Ui(Function() frm.TextBox1.Text))
+            TestHost.Ui(Sub()
+                            frm.chkVCardCal.Checked = False
+                            frm.txtMaxSubjectLen.Text = "40"
+                            frm.ComboBox1.SelectedIndex = 0
+                            frm.optExistingFiles2.Checked = True
+                            frm.Command4.PerformClick()
+                            frm.Command5.PerformClick()
+                        End Sub)
+            Assert.True(TestHost.StandInSaid("Explorer.exe /e, " & strArchive))
+            Assert.True(TestHost.StandInSaid("open http://www.archiver-vendor.example/Help/ArchivER/2.1.x/ArchivER.htm"))
+            TestHost.WhenShown(Of AboutBox1)(Sub(frmAbout)
+                                                 strAbout = frmAbout.Text
+                                                 frmAbout.Close()
+                                             End Sub)
+            TestHost.Ui(Sub() frm.Command3.PerformClick())
+            Assert.Equal("About OutlookArchivERAddin", strAbout)
+            TestHost.Ui(Sub() frm.CommandButton3.PerformClick())
+            Assert.Null(TestHost.OpenForm())
+
+            TestHost.Click(objWindow, "&Tools", "Arc&hivER Properties...")
+            frm = TestHost.OpenForm()
+            Assert.False(TestHost.Ui(Function() frm.chkVCardCal.Checked))
+            Assert.Equal("40", TestHost.Ui(Function() frm.txtMaxSubjectLen.Text))
+            Assert.Equal(0, TestHost.Ui(Function() frm.ComboBox1.SelectedIndex))
+            Assert.True(TestHost.Ui(Function() frm.optExistingFiles2.Checked))
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AuthorizationTabWithNoSavedCodeAndClear()
+        Dim objWindow As OutlookHost.ExplorerWindow = Nothing
+        Dim frm As frmMain = OpenFromToolbar("Properties", objWindow)
+        Try
+            TestHost.Ui(Sub() frm.TabControl1.SelectTab(3))
+            Assert.Equal("", TestHost.Ui(Function() frm.txtAuthorizationCode.Text))
+            Assert.False(bolAuthorized)
+            TestHost.Ui(Sub()
+                            frm.txtAuthorizationCode.Text = "0123456789ABCDEF"
+                            frm.btnClear.PerformClick()
+                        End Sub)
+            Assert.Equal("", TestHost.Ui(Function() frm.txtAuthorizationCode.Text))
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+End Class
