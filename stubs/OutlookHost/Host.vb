@@ -116,6 +116,7 @@ Public Class ExplorerWindow
 
     ''' <summary>The explorer closes with its window, then the add-in shuts down.</summary>
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        RemoveHandler Explorer.CommandBars.Changed, AddressOf ShowBars
         If Not blnClosed Then Explorer.Close()
         CType(AddIn, Microsoft.Office.Tools.Outlook.Application).OnShutdown()
         MyBase.OnFormClosed(e)
