@@ -209,9 +209,9 @@ Partial Public Class frmMain
             optExistingFiles2.Checked = True
         End If
 
-        ' /aa ignores /ads and /ade and runs the end date up to the picker's limit.
+        ' /aa ignores /ads and /ade and runs both dates out to the pickers' limits.
         If InStr(LCase(Command), "/aa") > 0 Then
-            DateTimePicker1.Value = DateSerial(1700, 1, 1)
+            DateTimePicker1.Value = DateTimePicker1.MinDate
             DateTimePicker2.Value = DateTimePicker2.MaxDate
             bolDateSelected = True
             SetDatePicker()
@@ -292,20 +292,20 @@ Partial Public Class frmMain
         End If
 
         If GetArg("af", strTmp, "/") Then
-            ' Folders are separated by "|" and matched against node paths without regard to case.
+            ' Folders are separated by "|" and matched against the paths of all nodes without regard
+            ' to case.
             aStm = Split(strTmp, "|")
             For lngCount = LBound(aStm) To UBound(aStm)
                 If Trim(aStm(lngCount)) <> "" Then
                     bolFoundFolder = False
-                    For i = 0 To TreeView1.Nodes.Count - 1
-                        If LCase(TreeView1.Nodes(i).FullPath) = LCase(aStm(lngCount)) Then
-                            TreeView1.Nodes(i).Checked = True
+                    For i = 0 To AllNodes().Count - 1
+                        If LCase(AllNodes()(i).FullPath) = LCase(aStm(lngCount)) Then
+                            AllNodes()(i).Checked = True
                             bolFoundFolder = True
-                            ' SelectedNode is set first because the handler gets Nothing for its
-                            ' sender and event arguments.
+                            ' SelectedNode is set first; the handler gets Nothing for its sender.
                             If chkRecurseFolders.Checked Then
-                                TreeView1.SelectedNode = TreeView1.Nodes(i)
-                                Call TreeView1_AfterCheck(Nothing, Nothing)
+                                TreeView1.SelectedNode = AllNodes()(i)
+                                Call TreeView1_AfterCheck(Nothing, New TreeViewEventArgs(TreeView1.SelectedNode))
                             End If
                         End If
                     Next i
@@ -319,22 +319,22 @@ Partial Public Class frmMain
                             Else
                                 strTmp = strTmp & "\" & aStr(lngCount2)
                             End If
-                            For i = 0 To TreeView1.Nodes.Count - 1
-                                If LCase(TreeView1.Nodes(i).FullPath) = LCase(strTmp) Then
-                                    TreeView1.Nodes(i).Checked = True
+                            For i = 0 To AllNodes().Count - 1
+                                If LCase(AllNodes()(i).FullPath) = LCase(strTmp) Then
+                                    AllNodes()(i).Checked = True
                                     ' The folder only counts as found when the last segment
                                     ' matched.
                                     bolFoundFolder = lngCount2 = UBound(aStr)
                                     ' An intermediate match with no child nodes yet is passed to
                                     ' the double-click handler.
-                                    If Not bolFoundFolder And TreeView1.Nodes(i).GetNodeCount(False) = 0 Then
-                                        TreeView1.SelectedNode = TreeView1.Nodes(i)
+                                    If Not bolFoundFolder And AllNodes()(i).GetNodeCount(False) = 0 Then
+                                        TreeView1.SelectedNode = AllNodes()(i)
                                         Call TreeView1_DoubleClick(Nothing, Nothing)
                                     End If
                                     If chkRecurseFolders.Checked Then
                                         If bolFoundFolder Then
-                                            TreeView1.SelectedNode = TreeView1.Nodes(i)
-                                            Call TreeView1_AfterCheck(Nothing, Nothing)
+                                            TreeView1.SelectedNode = AllNodes()(i)
+                                            Call TreeView1_AfterCheck(Nothing, New TreeViewEventArgs(TreeView1.SelectedNode))
                                         End If
                                     End If
                                 End If
@@ -365,5 +365,16 @@ Partial Public Class frmMain
         Me.Cursor = Cursors.Default
 
     End Sub
+
+    ''' <summary>
+    ''' All nodes of the folder tree, each before its subfolders.
+    ''' </summary>
+    Private Function AllNodes(Optional ByVal colNodes As TreeNodeCollection = Nothing) As List(Of TreeNode)
+        AllNodes = New List(Of TreeNode)
+        For Each tvwNode As TreeNode In If(colNodes, TreeView1.Nodes)
+            AllNodes.Add(tvwNode)
+            AllNodes.AddRange(AllNodes(tvwNode.Nodes))
+        Next
+    End Function
 
 End Class
