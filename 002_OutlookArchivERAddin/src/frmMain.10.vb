@@ -118,7 +118,7 @@ Partial Public Class frmMain
                     Select Case LCase(strCDOItems(lngCDO))
                         Case "headers"
                             If Not objCDOItem Is Nothing Then
-                                strEntryID = objCDOItem.Fields(&H7D001E)
+                                strEntryID = objCDOItem.Fields(&H7D001E).Value
                             End If
 
                         Case "conversationtopic"

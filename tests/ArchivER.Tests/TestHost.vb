@@ -74,7 +74,7 @@ Public NotInheritable Class TestHost
     Public Shared Function MakeMailbox() As String
         Dim strBox As String = Path.Combine(NewFolder(), "mailbox")
         Dim strRecent As String = Format(Now.AddDays(-1), "yyyy-MM-dd HH:mm")
-        Item(strBox, "Personal Folders/Inbox/0001.item", "MailItem", "Subject: Quarterly report", "SenderName: Doe, John", "ReceivedTime: " & strRecent, "TransportMessageHeaders: Received: from mail.example.org")
+        Item(strBox, "Personal Folders/Inbox/0001.item", "MailItem", "Subject: Quarterly report", "SenderName: Doe, John", "To: me@example.org", "ReceivedTime: " & strRecent, "TransportMessageHeaders: Received: from mail.example.org")
         File.WriteAllText(Path.Combine(strBox, "Personal Folders/Inbox/0001.item.attachments/report.txt"), "1 2 3")
         Item(strBox, "Personal Folders/Inbox/0002.item", "MailItem", "Subject: Lunch?", "SenderName: Roe, Jane", "ReceivedTime: 2001-05-10 12:00")
         Item(strBox, "Personal Folders/Inbox/Projects/0001.item", "PostItem", "Subject: Project notes", "CreationTime: " & strRecent)
@@ -149,7 +149,8 @@ Public NotInheritable Class TestHost
 
     ''' <summary>Runs the host stand-in as its own process, as the README's start does.</summary>
     Public Shared Function RunHost(ByVal strArgs As String) As Integer
-        Dim objStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "OutlookHost.exe") & """ " & strArgs)
+        ' Mono reads a backslash in the arguments as an escape, as a shell does.
+        Dim objStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "OutlookHost.exe") & """ " & strArgs.Replace("\", "\\"))
         objStart.UseShellExecute = False
         Using objProcess As Process = Process.Start(objStart)
             If Not objProcess.WaitForExit(120000) Then
