@@ -238,11 +238,11 @@ Partial Public Class frmMain
         CurrFolder += 1
         ' Each part of the folder's path becomes one directory, e.g. "\\Personal Folders\Inbox"
         ' gives "<archive>\Personal Folders\Inbox".
-        strFolderPath = strInArchiveDirectory
+        strFolderPath = ""
         For Each x In Split(Mid(oInFolder.FolderPath, 3), "\")
             strFolderPath = strFolderPath & "\" & CleanName(x)
         Next
-        strFolderPath = CleanPath(strFolderPath)
+        strFolderPath = strInArchiveDirectory & CleanPath(strFolderPath)
         If Not My.Computer.FileSystem.DirectoryExists(strFolderPath) Then
             My.Computer.FileSystem.CreateDirectory(strFolderPath)
         End If

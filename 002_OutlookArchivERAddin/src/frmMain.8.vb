@@ -270,8 +270,9 @@ Partial Public Class frmMain
                     End If
                 ElseIf IsNumeric(strTmp) Then
                     ' With /ads 7 and /ade 1, the end is one day back and the start is eight days
-                    ' back.
-                    DateTimePicker2.Value = DateAdd("d", -Math.Abs(CLng(strTmp)), Now)
+                    ' back. The days count back from MaxDate, the current moment, as a later Now
+                    ' could already be past it.
+                    DateTimePicker2.Value = DateAdd("d", -Math.Abs(CLng(strTmp)), DateTimePicker2.MaxDate)
                     If lngCount3 > -1 Then
                         DateTimePicker1.Value = DateAdd("d", -lngCount3, DateTimePicker2.Value)
                     End If

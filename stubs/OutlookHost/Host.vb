@@ -22,7 +22,12 @@ Public Module Host
         objWindow.AddIn = CType(Activator.CreateInstance(objType, New RuntimeCallback(objApp)), IStartup)
         objWindow.AddIn.Initialize()
         objWindow.AddIn.InitializeDataBindings()
-        objWindow.AddIn.FinishInitialization()
+        ' As the VSTO runtime does, an error the add-in's Startup raises is reported, not fatal.
+        Try
+            objWindow.AddIn.FinishInitialization()
+        Catch ex As Exception
+            Console.Error.WriteLine("The add-in's Startup failed: " & ex.ToString())
+        End Try
         Return objWindow
     End Function
 
