@@ -118,6 +118,13 @@ Public Class FormTests
         Try
             Assert.Equal(2, TestHost.Ui(Function() frm.TabControl1.SelectedIndex))
             Assert.Equal(strArchive, TestHost.Ui(Function() frm.TextBox1.Text))
+            ' A typed archive folder that does not exist yet is made.
+            TestHost.Ui(Sub()
+                            frm.TextBox1.Text = Path.Combine(strArchive, "new", "folder")
+                            frm.CheckSetButtons()
+                            frm.TextBox1.Text = strArchive
+                        End Sub)
+            Assert.True(Directory.Exists(Path.Combine(strArchive, "new", "folder")))
             TestHost.Ui(Sub()
                             frm.chkVCardCal.Checked = False
                             frm.txtMaxSubjectLen.Text = "40"

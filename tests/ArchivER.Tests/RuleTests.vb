@@ -36,6 +36,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub GetArgReadsASwitchOfTheCommandLine()
+        ' This process's own command line holds "--name value" switches.
+        Dim arrArgs() As String = Environment.GetCommandLineArgs()
+        Dim i As Integer = Array.FindIndex(arrArgs, Function(a) a.StartsWith("--"))
+        Dim strValue As String = Nothing
+        Assert.True(GetArg(arrArgs(i).Substring(2), strValue, "--"))
+        Assert.Equal(arrArgs(i + 1), strValue)
+        Assert.False(GetArg("nosuchswitch", strValue, "--"))
+    End Sub
+
+    <Fact>
     Public Sub CleanFolderNameDropsTheSizeSuffix()
         Assert.Equal("Inbox", frm.CleanFolderName("Inbox (12 KB)"))
         Assert.Equal("Inbox (12)", frm.CleanFolderName("Inbox (12)"))
