@@ -23,7 +23,6 @@ Partial Public Class frmMain
         Dim x As String
         Dim ItemType As String
         Dim oInMail As Long
-        Dim SenderName As String
         Dim bolWillArchive As Boolean
 
         'make sure analyze is still checked
@@ -95,60 +94,7 @@ Partial Public Class frmMain
 
             If bolWillArchive Then
                 StatusMsg.Text = "Analyzing item " & Format(i) & "/" & Format(oInFolder.Items.Count) & " in folder " & oInFolder.Name & "..."
-                Select Case ItemType
-                    Case "MailItem"
-                        If oInFolder.Items(i).ConversationTopic <> "" Then
-                            x = Trim(CleanName(oInFolder.Items(i).ConversationTopic))
-                        Else
-                            x = Trim(CleanName(oInFolder.Items(i).Subject))
-                        End If
-                        ' For example, if intMaxSubjectLen is 10, "Quarterly report" becomes
-                        ' "Quarterly ". Trimming happens before the cut, so a trailing space can
-                        ' remain.
-                        If x = "" Then
-                            x = "(No Subject)"
-                        Else
-                            If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
-                        End If
-
-                        If chkIncludeSenderName1.Checked Then
-                            ' A sender that cannot be read does not stop the scan.
-                            On Error Resume Next
-                            SenderName = oInFolder.Items(i).SenderName
-                            On Error GoTo 0
-                            If CleanName(SenderName) <> "" Then
-                                ' When checked, the name reads "Sender [Topic]"; otherwise it
-                                ' reads "Topic [Sender]".
-                                If chkIncludeSenderName2.Checked Then
-                                    x = CleanName(SenderName) & " [" & x & "]"
-                                Else
-                                    x = x & " [" & CleanName(SenderName) & "]"
-                                End If
-                            End If
-                        End If
-                    Case "AppointmentItem"
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                    Case "ContactItem"
-                        x = Trim(CleanName(oInFolder.Items(i).FullName))
-                    Case "NoteItem", "PostItem"
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                    Case "TaskItem"
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                    Case "OfficeDocumentItem"
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                    Case "ReportItem"
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                    Case "MeetingItem"
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                    Case "TaskRequestItem"
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                    Case Else
-                        x = Trim(CleanName(oInFolder.Items(i).Subject))
-                End Select
-
-                ' The length is cut again because an appended sender name can exceed the limit,
-                ' and the other item types have not been cut yet.
-                If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
+                x = ItemName(oInFolder.Items(i), ItemType)
                 Status_Item.Text = x
 
                 ' A failed Size read still counts the item below, but adds no bytes.
@@ -224,7 +170,6 @@ Partial Public Class frmMain
         Dim x As String
         Dim ItemType As String
         Dim oInItem As Object
-        Dim SenderName As String
         Dim strFolderPath As String
         Dim strFileName As String
         Dim lngFileType As Long
@@ -286,32 +231,7 @@ Partial Public Class frmMain
 
             If bolWillArchive Then
                 StatusMsg.Text = "Archiving item " & Format(i) & "/" & Format(oInFolder.Items.Count) & " in folder " & oInFolder.Name & "..."
-                Select Case ItemType
-                    Case "MailItem"
-                        If oInItem.ConversationTopic <> "" Then
-                            x = Trim(CleanName(oInItem.ConversationTopic))
-                        Else
-                            x = Trim(CleanName(oInItem.Subject))
-                        End If
-                        If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
-
-                        If chkIncludeSenderName1.Checked Then
-                            On Error Resume Next
-                            SenderName = oInItem.SenderName
-                            On Error GoTo 0
-                            If CleanName(SenderName) <> "" Then
-                                If chkIncludeSenderName2.Checked Then
-                                    x = CleanName(SenderName) & " [" & x & "]"
-                                Else
-                                    x = x & " [" & CleanName(SenderName) & "]"
-                                End If
-                            End If
-                        End If
-                    Case "ContactItem"
-                        x = Trim(CleanName(oInItem.FullName))
-                    Case Else
-                        x = Trim(CleanName(oInItem.Subject))
-                End Select
+                x = ItemName(oInItem, ItemType)
                 If x = "" Then x = "(No Subject)"
                 If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
                 Status_Item.Text = x
@@ -399,5 +319,70 @@ Partial Public Class frmMain
         Status_Attachment.Text = ""
         Refresh()
     End Sub
+
+    ''' <summary>
+    ''' The file name of an item: the topic or subject (a contact's full name), with the sender after
+    ''' or before it as the two checkboxes say, cut to intMaxSubjectLen.
+    ''' </summary>
+    Private Function ItemName(ByVal oItem As Object, ByVal ItemType As String) As String
+        Dim x As String
+        Dim SenderName As String
+
+        Select Case ItemType
+            Case "MailItem"
+                If oItem.ConversationTopic <> "" Then
+                    x = Trim(CleanName(oItem.ConversationTopic))
+                Else
+                    x = Trim(CleanName(oItem.Subject))
+                End If
+                ' For example, if intMaxSubjectLen is 10, "Quarterly report" becomes
+                ' "Quarterly ". Trimming happens before the cut, so a trailing space can
+                ' remain.
+                If x = "" Then
+                    x = "(No Subject)"
+                Else
+                    If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
+                End If
+
+                If chkIncludeSenderName1.Checked Then
+                    ' A sender that cannot be read does not stop the scan.
+                    On Error Resume Next
+                    SenderName = oItem.SenderName
+                    On Error GoTo 0
+                    If CleanName(SenderName) <> "" Then
+                        ' When checked, the name reads "Sender [Topic]"; otherwise it
+                        ' reads "Topic [Sender]".
+                        If chkIncludeSenderName2.Checked Then
+                            x = CleanName(SenderName) & " [" & x & "]"
+                        Else
+                            x = x & " [" & CleanName(SenderName) & "]"
+                        End If
+                    End If
+                End If
+            Case "AppointmentItem"
+                x = Trim(CleanName(oItem.Subject))
+            Case "ContactItem"
+                x = Trim(CleanName(oItem.FullName))
+            Case "NoteItem", "PostItem"
+                x = Trim(CleanName(oItem.Subject))
+            Case "TaskItem"
+                x = Trim(CleanName(oItem.Subject))
+            Case "OfficeDocumentItem"
+                x = Trim(CleanName(oItem.Subject))
+            Case "ReportItem"
+                x = Trim(CleanName(oItem.Subject))
+            Case "MeetingItem"
+                x = Trim(CleanName(oItem.Subject))
+            Case "TaskRequestItem"
+                x = Trim(CleanName(oItem.Subject))
+            Case Else
+                x = Trim(CleanName(oItem.Subject))
+        End Select
+
+        ' The length is cut again because an appended sender name can exceed the limit,
+        ' and the other item types have not been cut yet.
+        If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
+        ItemName = x
+    End Function
 
 End Class
