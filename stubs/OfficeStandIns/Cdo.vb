@@ -21,11 +21,11 @@ Namespace MAPI
 
         ''' <summary>Nothing when no item has that EntryID in that store.</summary>
         Public Function GetMessage(ByVal ID As Object, Optional ByVal StoreID As Object = Nothing) As Object Implements _Session.GetMessage
-            Dim strPath As String = EntryIDs.ToPath(CStr(ID))
-            If Not File.Exists(objNameSpace.Root & "/" & strPath) Then Return Nothing
-            Dim objFolder As MAPIFolder = objNameSpace.GetFolderFromID(EntryIDs.FromPath(objNameSpace.Root, Path.GetDirectoryName(objNameSpace.Root & "/" & strPath)))
+            Dim strPath As String = objNameSpace.Root & "/" & EntryIDs.ToPath(CStr(ID))
+            If Not File.Exists(strPath) Then Return Nothing
+            Dim objFolder As MAPIFolder = objNameSpace.GetFolderFromID(EntryIDs.FromPath(objNameSpace.Root, Path.GetDirectoryName(strPath)))
             If StoreID IsNot Nothing AndAlso CStr(StoreID) <> objFolder.StoreID Then Return Nothing
-            Return New Message(MailboxItem.Open(objNameSpace.Root & "/" & strPath, objFolder))
+            Return New Message(MailboxItem.Open(strPath, objFolder))
         End Function
     End Class
 

@@ -59,7 +59,7 @@ Namespace OutlookArchivERAddin
                 Return nSize - 2
             End If
             strBuffer = (sbList.ToString() & vbNullChar).PadRight(nSize)
-            Return Math.Max(sbList.Length, 0)
+            Return sbList.Length
         End Function
 
         ''' <summary>A path with no drive letter keeps the current drive; others go to the run-time.</summary>
