@@ -9,32 +9,69 @@ Imports OutlookArchivERAddin
 Public NotInheritable Class TestHost
 
     Private Shared objInvoker As Form
+    ''' <summary>The texts of the message boxes that were shown, and closed, since the last check.</summary>
+    Private Shared ReadOnly colMessages As New List(Of String)
 
     Shared Sub New()
         Dim objReady As New Threading.ManualResetEvent(False)
         Dim frmInvoker As Form = Nothing
+        Dim exStart As Exception = Nothing
         ' The thread must not touch this class's fields while this constructor runs.
         Dim objThread As New Threading.Thread(Sub()
-                                                  frmInvoker = New Form()
-                                                  Dim hwnd As IntPtr = frmInvoker.Handle
+                                                  Try
+                                                      frmInvoker = New Form()
+                                                      Dim hwnd As IntPtr = frmInvoker.Handle
+                                                      ' Nobody answers a message box here: it is noted and closed.
+                                                      Dim tmrWatch As New Timer With {.Interval = 250, .Enabled = True}
+                                                      AddHandler tmrWatch.Tick, Sub() CloseMessageBoxes()
+                                                  Catch ex As Exception
+                                                      exStart = ex
+                                                  End Try
                                                   objReady.Set()
-                                                  System.Windows.Forms.Application.Run()
+                                                  If exStart Is Nothing Then System.Windows.Forms.Application.Run()
                                               End Sub)
         objThread.SetApartmentState(Threading.ApartmentState.STA)
         objThread.IsBackground = True
         objThread.Start()
         objReady.WaitOne()
+        If exStart IsNot Nothing Then Throw New InvalidOperationException("The window thread did not start", exStart)
         objInvoker = frmInvoker
         Environment.SetEnvironmentVariable("MONO_IOMAP", "all")
         Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/shell")) & ":" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
+    Private Shared Sub CloseMessageBoxes()
+        For Each frmBox As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
+            Dim fldText As Reflection.FieldInfo = frmBox.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            SyncLock colMessages
+                colMessages.Add(frmBox.Text & ": " & If(fldText Is Nothing, "", CStr(fldText.GetValue(frmBox))))
+            End SyncLock
+            frmBox.Close()
+        Next
+    End Sub
+
+    ''' <summary>Fails when a message box was shown since the last check.</summary>
+    Public Shared Sub AssertNoMessageBox()
+        SyncLock colMessages
+            Dim strShown As String = String.Join(" | ", colMessages)
+            colMessages.Clear()
+            Assert.True(strShown = "", "A message box was shown: " & strShown)
+        End SyncLock
+    End Sub
+
+    ''' <summary>Runs the function on the window thread; after two minutes it fails rather than waits on.</summary>
     Public Shared Function Ui(Of T)(ByVal f As Func(Of T)) As T
-        Return CType(objInvoker.Invoke(f), T)
+        If Not objInvoker.InvokeRequired Then Return f()
+        Dim objResult As IAsyncResult = objInvoker.BeginInvoke(f)
+        If Not objResult.AsyncWaitHandle.WaitOne(120000) Then Throw New TimeoutException("The window thread did not answer")
+        Return CType(objInvoker.EndInvoke(objResult), T)
     End Function
 
     Public Shared Sub Ui(ByVal a As Action)
-        objInvoker.Invoke(a)
+        Ui(Function()
+               a()
+               Return True
+           End Function)
     End Sub
 
     ''' <summary>Once a window of type T opens (a modal one too), hands it to the action.</summary>
@@ -114,14 +151,16 @@ Public NotInheritable Class TestHost
                   End Function)
     End Function
 
-    ''' <summary>Closes the add-in's forms, then the explorer window.</summary>
+    ''' <summary>Closes the add-in's forms, then the explorer window; fails when a message box was shown.</summary>
     Public Shared Sub Close(ByVal objWindow As OutlookHost.ExplorerWindow)
         Ui(Sub()
                For Each frmOpen As frmMain In System.Windows.Forms.Application.OpenForms.OfType(Of frmMain)().ToList()
                    frmOpen.Close()
                Next
                objWindow.Close()
-           End Sub)
+               AssertNoMessageBox()
+    End Sub)
+        AssertNoMessageBox()
     End Sub
 
     ''' <summary>Clicks the entry of the explorer's menu or toolbar with that text path.</summary>
