@@ -16,7 +16,7 @@ Public NotInheritable Class TestHost
         Dim objReady As New Threading.ManualResetEvent(False)
         Dim frmInvoker As Form = Nothing
         Dim exStart As Exception = Nothing
-        ' The thread must not touch this class's fields while this constructor runs.
+        ' The thread reaches this class's members only from its message loop, once this constructor no longer waits for it.
         Dim objThread As New Threading.Thread(Sub()
                                                   Try
                                                       frmInvoker = New Form()
@@ -158,8 +158,7 @@ Public NotInheritable Class TestHost
                    frmOpen.Close()
                Next
                objWindow.Close()
-               AssertNoMessageBox()
-    End Sub)
+           End Sub)
         AssertNoMessageBox()
     End Sub
 
