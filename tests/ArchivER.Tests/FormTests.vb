@@ -18,6 +18,15 @@ Public Class FormTests
         Return TestHost.Ui(Function() AllNodes(frm.TreeView1.Nodes).FirstOrDefault(Function(n) n.FullPath = strPath))
     End Function
 
+    ''' <summary>Selects the folder, then Select All of the tree's menu.</summary>
+    Private Shared Sub SelectAllUnder(ByVal frm As frmMain, ByVal strPath As String)
+        TestHost.Ui(Sub()
+                        frm.TreeView1.SelectedNode = Node(frm, strPath)
+                        frm.Text1ToolStripMenuItem.PerformClick()
+                        frm.SelectAllToolStripMenuItem.PerformClick()
+                    End Sub)
+    End Sub
+
     Private Shared Function AllNodes(ByVal colNodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
         Return colNodes.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
     End Function
@@ -60,11 +69,7 @@ Public Class FormTests
                         End Sub)
             Assert.NotNull(Node(frm, "Personal Folders\Inbox\Projects"))
 
-            TestHost.Ui(Sub()
-                            frm.TreeView1.SelectedNode = Node(frm, "Personal Folders")
-                            frm.Text1ToolStripMenuItem.PerformClick()
-                            frm.SelectAllToolStripMenuItem.PerformClick()
-                        End Sub)
+            SelectAllUnder(frm, "Personal Folders")
             Assert.True(Node(frm, "Personal Folders\Inbox\Projects").Checked)
             Assert.True(Node(frm, "Personal Folders\Calendar").Checked)
             Assert.Contains("Ready", TestHost.Ui(Function() frm.StatusStrip1.Items(2).Text))
@@ -93,12 +98,8 @@ Public Class FormTests
         Dim objWindow As OutlookHost.ExplorerWindow = Nothing
         Dim frm As frmMain = OpenFromToolbar("Archive", objWindow)
         Try
-            TestHost.Ui(Sub()
-                            frm.TreeView1.SelectedNode = Node(frm, "Personal Folders\Inbox")
-                            frm.Text1ToolStripMenuItem.PerformClick()
-                            frm.SelectAllToolStripMenuItem.PerformClick()
-                            frm.Command2.PerformClick()
-                        End Sub)
+            SelectAllUnder(frm, "Personal Folders\Inbox")
+            TestHost.Ui(Sub() frm.Command2.PerformClick())
             Assert.Equal("Folders (0/2)", TestHost.Ui(Function() frm.LabelStatus1.Text))
             Assert.Equal("Items (0/2)", TestHost.Ui(Function() frm.LabelStatus2.Text))
             Assert.Equal("Attachments (0/1)", TestHost.Ui(Function() frm.LabelStatus3.Text))
