@@ -236,16 +236,15 @@ Partial Public Class frmMain
                 If x.Length > intMaxSubjectLen Then x = x.Remove(intMaxSubjectLen)
                 Status_Item.Text = x
 
-                ' Contacts and appointments as vCard and vCal get no suffix here, so that
-                ' ExportThisFile adds theirs.
+                ' Contacts and appointments as vCard and vCal take the suffixes ExportThisFile gives them.
                 lngFileType = intFileSaveType
                 strFileName = strFolderPath & "\" & x & strSuffix
                 If chkVCardCal.Checked And ItemType = "ContactItem" Then
                     lngFileType = Outlook.OlSaveAsType.olVCard
-                    strFileName = strFolderPath & "\" & x
+                    strFileName = strFolderPath & "\" & x & ".vcd"
                 ElseIf chkVCardCal.Checked And ItemType = "AppointmentItem" Then
                     lngFileType = Outlook.OlSaveAsType.olVCal
-                    strFileName = strFolderPath & "\" & x
+                    strFileName = strFolderPath & "\" & x & ".vcf"
                 End If
 
                 ExportThisFile(oInItem, strFileName, lngFileType, dItemDate)

@@ -489,15 +489,15 @@ Partial Public Class frmMain
                                     End If
                                 Else
                                     'Folder has no subfolders but has items
-                                    TreeView1.Nodes.Item(oNode.Name).Checked = False
+                                    TreeView1.Nodes.Find(oNode.Name, True)(0).Checked = False
                                     bolAccessDenied = True
                                 End If
                             Else
                                 'There are subfolders...
-                                TreeView1.Nodes.Item(oNode.Name).Checked = False
-                                If TreeView1.Nodes.Item(oNode.Name).Tag = "" Then
-                                    intImgList = TreeView1.Nodes.Item(oNode.Name).NodeFont
-                                    TreeView1.Nodes.Item(oNode.Name).NodeFont = intImgList
+                                TreeView1.Nodes.Find(oNode.Name, True)(0).Checked = False
+                                If TreeView1.Nodes.Find(oNode.Name, True)(0).Tag = "" Then
+                                    intImgList = TreeView1.Nodes.Find(oNode.Name, True)(0).NodeFont
+                                    TreeView1.Nodes.Find(oNode.Name, True)(0).NodeFont = intImgList
                                 Else
                                     'Folder has subfolders
                                     bolAccessDenied = True
@@ -524,6 +524,7 @@ Partial Public Class frmMain
 
                     Call CheckSetButtons()
                 Loop
+                If Not bolArchiving Then Exit Do
             Loop
         End If
         ' The XML record is written on every path through this handler, including a stopped

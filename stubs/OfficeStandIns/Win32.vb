@@ -1,6 +1,7 @@
 ' Stand-in for the Windows calls the add-in makes that Mono cannot reach: User32's window longs,
-' kernel32's profile sections, and the VB run-time's ChDrive and Dir where they fail on a path
-' with no drive. It lies in the add-in's own namespace, so the add-in's calls find it first.
+' kernel32's profile sections, the VB run-time's ChDrive and Dir where they fail on a path with
+' no drive, and its MkDir, whose error for an existing folder differs from Windows'. It lies in
+' the add-in's own namespace, so the add-in's calls find it first.
 Imports System.Text
 
 Namespace OutlookArchivERAddin
@@ -73,6 +74,12 @@ Namespace OutlookArchivERAddin
             If PathName.EndsWith("\.") AndAlso Directory.Exists(PathName.Substring(0, PathName.Length - 2)) Then Return "."
             Return FileSystem.Dir(PathName, Attributes)
         End Function
+
+        ''' <summary>A folder that already exists raises error 75, as Windows' run-time does; others go to the run-time.</summary>
+        Public Sub MkDir(ByVal Path As String)
+            If Directory.Exists(Path) Then Err.Raise(75)
+            FileSystem.MkDir(Path)
+        End Sub
 
     End Module
 

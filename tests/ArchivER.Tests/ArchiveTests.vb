@@ -7,13 +7,13 @@ Public Class ArchiveTests
     Public Sub New()
         TestHost.ClearSettings()
         strBox = TestHost.MakeMailbox()
-        strArchive = Path.Combine(Path.GetDirectoryName(strBox), "archive")
-        Directory.CreateDirectory(strArchive)
+        ' Not made beforehand: the add-in makes it, as for a new user. Its name holds a dot.
+        strArchive = Path.Combine(Path.GetDirectoryName(strBox), "archive.files")
     End Sub
 
-    ''' <summary>Archives Inbox and Old Mail of the two stores, all dates, unattended; /anx ends the host.</summary>
-    Private Sub Archive(ByVal strSwitches As String)
-        Assert.Equal(0, TestHost.RunHost("/an /al " & strArchive.Replace("/", "\") & " /af Personal Folders\Inbox|Archive Folders\Old Mail /aa " & strSwitches & " /anx"))
+    ''' <summary>Archives the folders, by default Inbox and Old Mail of the two stores, all dates, unattended; /anx ends the host.</summary>
+    Private Sub Archive(ByVal strSwitches As String, Optional ByVal strFolders As String = "Personal Folders\Inbox|Archive Folders\Old Mail")
+        Assert.Equal(0, TestHost.RunHost("/an /al " & strArchive.Replace("/", "\") & " /af " & strFolders & " /aa " & strSwitches & " /anx"))
     End Sub
 
     Private Function Archived(ByVal strFile As String) As String
@@ -44,6 +44,13 @@ Public Class ArchiveTests
         xDoc.Load(Directory.GetFiles(strArchive, "ArchivER_*.xml")(0))
         Assert.Equal({"\\Archive Folders\Old Mail", "\\Personal Folders\Inbox"}, xDoc.SelectNodes("/Session/Folders/Folder").Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText).OrderBy(Function(s) s).ToArray())
         Assert.True(File.Exists(Path.Combine(strBox, "Personal Folders/Inbox/0001.item")))
+    End Sub
+
+    <Fact>
+    Public Sub ContactsAndAppointmentsAreSavedAsVCardAndVCal()
+        Archive("/fmt rtf /dsn", "Personal Folders\Calendar|Personal Folders\Contacts")
+        Assert.StartsWith("BEGIN:VCARD", File.ReadAllText(Archived("Personal Folders/Contacts/Ann B. Smith.vcd")))
+        Assert.StartsWith("BEGIN:VCALENDAR", File.ReadAllText(Archived("Personal Folders/Calendar/Review of v1.5.vcf")))
     End Sub
 
     <Fact>
