@@ -94,6 +94,51 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub StopEndsTheSessionPartWay()
+        Dim objWindow As OutlookHost.ExplorerWindow = Nothing
+        Dim frm As frmMain = OpenFromToolbar("Archive", objWindow)
+        Dim strBox As String = Environment.GetEnvironmentVariable("OUTLOOK_MAILBOX")
+        Dim strArchive As String = GetSetting("ArchivER", "Settings", "Location", "")
+        For i As Integer = 1 To 300
+            File.WriteAllText(Path.Combine(strBox, "Archive Folders/Old Mail/" & i & ".mail.item"), "Type: MailItem" & vbLf & "Subject: Mail " & i & vbLf & "ReceivedTime: " & Format(Now.AddDays(-1), "yyyy-MM-dd HH:mm") & vbLf & vbLf & "Body" & vbLf)
+        Next
+        Try
+            TestHost.Answer("Are you sure you want to archive", DialogResult.Yes)
+            TestHost.Answer("Are you sure you want to stop", DialogResult.Yes)
+            TestHost.Answer("Archiving selected folders to", DialogResult.OK)
+            ' Old Mail comes first; Stop is clicked once 20 of its items are archived, so Calendar is not reached.
+            SelectAllUnder(frm, "Archive Folders\Old Mail")
+            SelectAllUnder(frm, "Personal Folders\Calendar")
+            TestHost.Ui(Sub()
+                            Dim tmrStop As New Timer With {.Interval = 20}
+                            AddHandler tmrStop.Tick, Sub()
+                                                         If frm.CommandButton1.Text = "&Stop" And frm.ProgressBar2.Value >= 20 Then
+                                                             tmrStop.Stop()
+                                                             frm.CommandButton1.PerformClick()
+                                                         End If
+                                                     End Sub
+                            tmrStop.Start()
+                            frm.CommandButton1.PerformClick()
+                        End Sub)
+            Assert.Contains(TestHost.colAnswered, Function(s) s.StartsWith("Are you sure you want to stop"))
+            Assert.Contains(TestHost.colAnswered, Function(s) s.StartsWith("Archiving selected folders to"))
+            Assert.Equal("&Archive", TestHost.Ui(Function() frm.CommandButton1.Text))
+            Assert.True(TestHost.Ui(Function() frm.TreeView1.Enabled And frm.TextBox1.Enabled))
+            Dim intArchived As Integer = Directory.GetFiles(Path.Combine(strArchive, "Archive Folders/Old Mail")).Length
+            Assert.InRange(intArchived, 20, 290)
+            Assert.Equal(301 - intArchived, Directory.GetFiles(Path.Combine(strBox, "Archive Folders/Old Mail"), "*.item").Length)
+            Assert.False(Directory.Exists(Path.Combine(strArchive, "Personal Folders")))
+            Assert.True(File.Exists(Path.Combine(strBox, "Personal Folders/Calendar/0001.item")))
+            ' The log is closed: every saved file is in it.
+            Dim strLog As String = File.ReadAllText(Directory.GetFiles(strArchive, "ArchivER_*.log")(0))
+            Assert.Equal(intArchived, strLog.Split({"Success: Saved"}, StringSplitOptions.None).Length - 1)
+            Assert.Single(Directory.GetFiles(strArchive, "ArchivER_*.xml"))
+        Finally
+            TestHost.Close(objWindow)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnalyzeCountsTheCheckedFoldersInTheDateRange()
         Dim objWindow As OutlookHost.ExplorerWindow = Nothing
         Dim frm As frmMain = OpenFromToolbar("Archive", objWindow)

@@ -11,6 +11,9 @@ Public NotInheritable Class TestHost
     Private Shared objInvoker As Form
     ''' <summary>The texts of the message boxes that were shown, and closed, since the last check.</summary>
     Private Shared ReadOnly colMessages As New List(Of String)
+    ''' <summary>The answers for message boxes by the start of their text, and the texts of the boxes so answered.</summary>
+    Private Shared ReadOnly dicAnswers As New Dictionary(Of String, DialogResult)
+    Public Shared ReadOnly colAnswered As New List(Of String)
 
     Shared Sub New()
         Dim objReady As New Threading.ManualResetEvent(False)
@@ -43,11 +46,25 @@ Public NotInheritable Class TestHost
     Private Shared Sub CloseMessageBoxes()
         For Each frmBox As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
             Dim fldText As Reflection.FieldInfo = frmBox.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim strText As String = If(fldText Is Nothing, "", CStr(fldText.GetValue(frmBox)))
             SyncLock colMessages
-                colMessages.Add(frmBox.Text & ": " & If(fldText Is Nothing, "", CStr(fldText.GetValue(frmBox))))
+                Dim strKey As String = dicAnswers.Keys.FirstOrDefault(Function(k) strText.StartsWith(k))
+                If strKey Is Nothing Then
+                    colMessages.Add(frmBox.Text & ": " & strText)
+                    frmBox.Close()
+                Else
+                    colAnswered.Add(strText)
+                    frmBox.DialogResult = dicAnswers(strKey)
+                End If
             End SyncLock
-            frmBox.Close()
         Next
+    End Sub
+
+    ''' <summary>Until the next Close, a message box whose text starts with strText is answered with the result.</summary>
+    Public Shared Sub Answer(ByVal strText As String, ByVal objResult As DialogResult)
+        SyncLock colMessages
+            dicAnswers(strText) = objResult
+        End SyncLock
     End Sub
 
     ''' <summary>Fails when a message box was shown since the last check.</summary>
@@ -159,6 +176,10 @@ Public NotInheritable Class TestHost
                Next
                objWindow.Close()
            End Sub)
+        SyncLock colMessages
+            dicAnswers.Clear()
+            colAnswered.Clear()
+        End SyncLock
         AssertNoMessageBox()
     End Sub
 
