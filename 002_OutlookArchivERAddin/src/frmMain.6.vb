@@ -468,6 +468,7 @@ Partial Public Class frmMain
                     oSubFolder = GetSelectedTreeFolder(oNode)
                     If Not (oSubFolder Is Nothing) Then
                         If (chkDeleteMsg2.Checked) Then
+                            colFoundNodes = TreeView1.Nodes.Find(oNode.Name, True)
                             If (oSubFolder.Folders.Count = 0) Then
                                 'No subfolders...
                                 If oSubFolder.Items.Count = 0 Then
@@ -489,15 +490,15 @@ Partial Public Class frmMain
                                     End If
                                 Else
                                     'Folder has no subfolders but has items
-                                    TreeView1.Nodes.Find(oNode.Name, True)(0).Checked = False
+                                    colFoundNodes(0).Checked = False
                                     bolAccessDenied = True
                                 End If
                             Else
                                 'There are subfolders...
-                                TreeView1.Nodes.Find(oNode.Name, True)(0).Checked = False
-                                If TreeView1.Nodes.Find(oNode.Name, True)(0).Tag = "" Then
-                                    intImgList = TreeView1.Nodes.Find(oNode.Name, True)(0).NodeFont
-                                    TreeView1.Nodes.Find(oNode.Name, True)(0).NodeFont = intImgList
+                                colFoundNodes(0).Checked = False
+                                If colFoundNodes(0).Tag = "" Then
+                                    intImgList = colFoundNodes(0).NodeFont
+                                    colFoundNodes(0).NodeFont = intImgList
                                 Else
                                     'Folder has subfolders
                                     bolAccessDenied = True
