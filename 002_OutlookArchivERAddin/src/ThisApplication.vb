@@ -223,26 +223,30 @@ Partial Public NotInheritable Class ThisApplication
         Dim intPrint As Integer = -2
         _MainMenu = inExplorer.CommandBars.ActiveMenuBar
         ' The field itself is the loop variable, so after Exit For it still points at the matching
-        ' popup. The same holds for the View, Tools and Help loops.
+        ' popup; with no match it is left Nothing. The same holds for the View, Tools and Help loops.
         For Each _FileMenu In _MainMenu.Controls
             If _FileMenu.Caption = "&File" Then
                 Exit For
             End If
+            _FileMenu = Nothing
         Next
         For Each _ViewMenu In _MainMenu.Controls
             If _ViewMenu.Caption = "&View" Then
                 Exit For
             End If
+            _ViewMenu = Nothing
         Next
         For Each _ToolsMenu In _MainMenu.Controls
             If _ToolsMenu.Caption = "&Tools" Then
                 Exit For
             End If
+            _ToolsMenu = Nothing
         Next
         For Each _AboutMenu In _MainMenu.Controls
             If _AboutMenu.Caption = "&Help" Then
                 Exit For
             End If
+            _AboutMenu = Nothing
         Next
         ' A leftover Archive popup from an earlier call is removed first, so repeated calls do not
         ' stack duplicate top-level menus.
@@ -349,7 +353,7 @@ Partial Public NotInheritable Class ThisApplication
             _mnuAbout.Style = MsoButtonStyle.msoButtonCaption
             _mnuAbout.Visible = True
             _mnuAbout.Enabled = True
-            _mnuProperties.Tag = "CALLEMEX"
+            _mnuAbout.Tag = "CALLEMEX"
         End If
     End Sub
 

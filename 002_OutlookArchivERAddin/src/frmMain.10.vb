@@ -58,9 +58,11 @@ Partial Public Class frmMain
 
         strEntryID = CallByName(objOutlookItem, "EntryId", CallType.Get)
 
-        ' The EntryID column is appended only when the late-bound read succeeded.
+        ' The EntryID column is filled only when the late-bound read succeeded; else it is empty.
         If Err.Number = 0 Then
             strOutputLine = strOutputLine & "," & strEntryID
+        Else
+            strOutputLine = strOutputLine & ","
         End If
 
         If strCDOItemID <> "" Then
@@ -209,9 +211,10 @@ Partial Public Class frmMain
                     End Select
                 End If
 
-                ' A value containing a comma is wrapped in double quotes so it stays one column.
-                If InStr(strEntryID, ",") > 0 Or InStr(strEntryID, ",") > 0 Then
-                    strEntryID = """" & strEntryID & """"
+                ' A value containing a comma, a double quote or a line break is wrapped in double
+                ' quotes, its own double quotes doubled, so it stays one column.
+                If InStr(strEntryID, ",") > 0 Or InStr(strEntryID, """") > 0 Or InStr(strEntryID, vbLf) > 0 Or InStr(strEntryID, vbCr) > 0 Then
+                    strEntryID = """" & Replace(strEntryID, """", """""") & """"
                 End If
 
                 strOutputLine = strOutputLine & "," & strEntryID
@@ -243,7 +246,7 @@ Partial Public Class frmMain
         DateTimePicker1.MaxDate = Now
         DateTimePicker2.MaxDate = Now
 
-        If DateDiff("d", Now, DateSerial(Year(Now), 1, 1)) < 30 Then
+        If DateDiff("d", DateSerial(Year(Now), 1, 1), Now) < 30 Then
             Me.DateTimePicker1.Value = DateSerial(Year(Now) - 1, 1, 1)
         Else
             Me.DateTimePicker1.Value = DateSerial(Year(Now), 1, 1)
@@ -284,9 +287,9 @@ Partial Public Class frmMain
         DateTimePicker1.MaxDate = DateTimePicker2.Value
         DateTimePicker2.MinDate = DateTimePicker1.Value
 
-        ' Archive-all holds only when the end equals Now and the start sits at its minimum. Any
+        ' Archive-all holds only when the end is today and the start sits at its minimum. Any
         ' narrower range shows the dates in red.
-        bolArchiveAll = (Now = DateTimePicker2.Value) And (DateTimePicker1.Value = DateTimePicker1.MinDate)
+        bolArchiveAll = (Now.Date = DateTimePicker2.Value.Date) And (DateTimePicker1.Value = DateTimePicker1.MinDate)
 
         If bolArchiveAll Then
             ' The ampersand makes "c" the label's access key.
@@ -303,11 +306,11 @@ Partial Public Class frmMain
 
     Private Sub txtMaxSubjectLen_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _
         txtMaxSubjectLen.TextChanged
-        ' An empty or non-positive length resets to 255. Setting Text raises TextChanged again,
-        ' and the second pass finds a valid value.
+        ' An empty, non-numeric or non-positive length resets to 255. Setting Text raises
+        ' TextChanged again, and the second pass finds a valid value.
         If txtMaxSubjectLen.Text = "" Then
             txtMaxSubjectLen.Text = CStr(255)
-        ElseIf CLng(txtMaxSubjectLen.Text) <= 0 Then
+        ElseIf Not IsNumeric(txtMaxSubjectLen.Text) OrElse CLng(txtMaxSubjectLen.Text) <= 0 Then
             txtMaxSubjectLen.Text = CStr(255)
         End If
     End Sub
@@ -349,7 +352,7 @@ Partial Public Class frmMain
                 Else
                     If MsgBoxResult.Yes = MsgBox("De-select ALL Folders and Items below '" & e.Node.Text & "'?",
                             MsgBoxStyle.Question + vbYesNo) Then
-                        Me.TreeView1.SelectedNode = Nothing
+                        Me.TreeView1.SelectedNode = e.Node
                         DeSelectAllToolStripMenuItem_Click(Nothing, Nothing)
                     End If
                 End If
@@ -371,12 +374,13 @@ Partial Public Class frmMain
             ' Answering No leaves the tree as it is and loads nothing.
             If MsgBoxResult.No = MsgBox("Reload the folders?", MsgBoxStyle.Question + MsgBoxStyle.YesNo) Then Exit Sub
 
+            ' A store's folder nodes are removed, and loaded again below.
             If Me.TreeView1.SelectedNode.Parent Is Nothing Then
-                For intNode = Me.TreeView1.Nodes.Count To 1 Step -1
-                    If TreeView1.Nodes(intNode).Parent Is Nothing Then
+                For intNode = Me.TreeView1.SelectedNode.Nodes.Count - 1 To 0 Step -1
+                    If TreeView1.SelectedNode.Nodes(intNode).Parent Is Nothing Then
                         Me.TreeView1.Nodes(1).Expand()
-                    ElseIf TreeView1.Nodes(intNode).Parent.FullPath = Me.TreeView1.SelectedNode.FullPath Then
-                        Me.TreeView1.Nodes.Remove(TreeView1.Nodes(intNode))
+                    ElseIf TreeView1.SelectedNode.Nodes(intNode).Parent.FullPath = Me.TreeView1.SelectedNode.FullPath Then
+                        Me.TreeView1.SelectedNode.Nodes.Remove(TreeView1.SelectedNode.Nodes(intNode))
                     End If
                 Next
             End If
@@ -400,7 +404,7 @@ Partial Public Class frmMain
                 strWhich = "L"
 
             Case System.Windows.Forms.MouseButtons.Right
-                Me.ContextMenuStrip1.Show(p)
+                Me.ContextMenuStrip1.Show(Me.TreeView1, p)
                 strWhich = "R"
 
             Case System.Windows.Forms.MouseButtons.Middle
@@ -438,7 +442,7 @@ Partial Public Class frmMain
             Else
                 If MsgBoxResult.Yes = MsgBox("De-select ALL Folders and Items below '" & e.Node.Text & "'?",
                         MsgBoxStyle.Question + vbYesNo) Then
-                    Me.TreeView1.SelectedNode = Nothing
+                    Me.TreeView1.SelectedNode = e.Node
                     DeSelectAllToolStripMenuItem_Click(Nothing, Nothing)
                 End If
             End If
@@ -474,6 +478,7 @@ Partial Public Class frmMain
         Handles Text1ToolStripMenuItem.Click
         ' Existing children are cleared so the reload does not add duplicate nodes. bolAutoRecurse
         ' is set only for this one load.
+        If Me.TreeView1.SelectedNode Is Nothing Then Exit Sub
         If Me.TreeView1.SelectedNode.GetNodeCount(False) > 0 Then Me.TreeView1.SelectedNode.Nodes.Clear()
         bolAutoRecurse = True
         LoadSelectedFolder(Nothing)
@@ -483,6 +488,7 @@ Partial Public Class frmMain
     Private Sub SelectAllToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
         Handles SelectAllToolStripMenuItem.Click
         ' Checking the node raises AfterCheck.
+        If Me.TreeView1.SelectedNode Is Nothing Then Exit Sub
         If Not Me.TreeView1.SelectedNode.Checked Then Me.TreeView1.SelectedNode.Checked = True
 
         Dim objNode As TreeNode = Me.TreeView1.SelectedNode

@@ -41,6 +41,7 @@ Partial Public Class frmMain
             End If
             ' Check the child nodes of this node.
             If childNode.GetNodeCount(False) > 0 Then SetCheckedNode = SetCheckedNode(childNode.Nodes, Key)
+            If SetCheckedNode Then Exit Function
         Next
     End Function
 

@@ -39,6 +39,7 @@ Partial Public Class frmMain
 
         If oNameSpc Is Nothing Then
             MsgBox("Error connecting to the Microsoft Mail Object interface ('MAPI').  Please verify it is correctly installed and registered.", vbCritical)
+            Cursor = Cursors.Default
             Exit Sub
         End If
 
@@ -90,6 +91,7 @@ Partial Public Class frmMain
 
         If oFolders Is Nothing Then
             MsgBox("Error connecting to the Folders in the Microsoft Mail Object interface ('MAPI') name space.  Please verify it is correctly installed and registered.", vbCritical)
+            Cursor = Cursors.Default
             Exit Sub
         End If
 

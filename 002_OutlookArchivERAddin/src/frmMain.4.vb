@@ -24,6 +24,7 @@ Partial Public Class frmMain
         Dim ItemType As String
         Dim oInMail As Long
         Dim bolWillArchive As Boolean
+        Dim intTries As Integer
 
         'make sure analyze is still checked
         If bolAnalyzing = False Then Exit Sub
@@ -45,9 +46,12 @@ Partial Public Class frmMain
             On Error Resume Next
             ItemType = ""
             ' Seeding Err.Number with 1 makes the loop run at least once. It then retries TypeName
-            ' until the read succeeds, with DoEvents between tries to keep the form responsive.
+            ' until the read succeeds, at most 10 times, with DoEvents between tries to keep the form
+            ' responsive. An item that is never read is counted as an access failure below.
             Err.Number = 1
-            Do While Err.Number <> 0
+            intTries = 0
+            Do While Err.Number <> 0 And intTries < 10
+                intTries += 1
                 Err.Clear()
                 ItemType = TypeName(oInFolder.Items(i))
                 System.Windows.Forms.Application.DoEvents()
@@ -241,10 +245,10 @@ Partial Public Class frmMain
                 strFileName = strFolderPath & "\" & x & strSuffix
                 If chkVCardCal.Checked And ItemType = "ContactItem" Then
                     lngFileType = Outlook.OlSaveAsType.olVCard
-                    strFileName = strFolderPath & "\" & x & ".vcd"
+                    strFileName = strFolderPath & "\" & x & ".vcf"
                 ElseIf chkVCardCal.Checked And ItemType = "AppointmentItem" Then
                     lngFileType = Outlook.OlSaveAsType.olVCal
-                    strFileName = strFolderPath & "\" & x & ".vcf"
+                    strFileName = strFolderPath & "\" & x & ".vcs"
                 End If
 
                 ExportThisFile(oInItem, strFileName, lngFileType, dItemDate)

@@ -88,11 +88,11 @@ Partial Public Class frmMain
                         Case Outlook.OlSaveAsType.olHTML
                             FileName = FileName & ".html"
                         Case Outlook.OlSaveAsType.olVCard
-                            FileName = FileName & ".vcd"
-                        Case Outlook.OlSaveAsType.olVCal
                             FileName = FileName & ".vcf"
+                        Case Outlook.OlSaveAsType.olVCal
+                            FileName = FileName & ".vcs"
                         Case Outlook.OlSaveAsType.olICal
-                            FileName = FileName & ".cal"
+                            FileName = FileName & ".ics"
                         Case Outlook.OlSaveAsType.olTemplate
                     End Select
                 End If
@@ -206,7 +206,7 @@ Partial Public Class frmMain
 
         oCDOEntryItem = Nothing
 
-        On Error GoTo 0
+        On Error Resume Next
 
         'Change the date modified
         If dItemDate.Date.Ticks = 0 Then
@@ -218,7 +218,7 @@ Partial Public Class frmMain
         IO.File.SetLastWriteTime(FileName, dItemDate)
 
         If Err.Number <> 0 Then
-            WriteLog("Error: Could not set date for [" & Mid(FileName, intArchDirLen) & "] to " & dItemDate & ".  Error # " & ErrNum & ".")
+            WriteLog("Error: Could not set date for [" & Mid(FileName, intArchDirLen) & "] to " & dItemDate & ".  Error # " & Err.Number & ".")
         End If
 
 
@@ -251,7 +251,7 @@ Partial Public Class frmMain
         If Command2.Text = "A&nalyze" Then
             Command2.Text = "&Stop"
             bolAnalyzing = True
-            ' CInt throws on non-numeric or empty text in the box.
+            ' The box holds a positive number: its TextChanged resets any other text to 255.
             intMaxSubjectLen = CInt(txtMaxSubjectLen.Text)
 
             ' The setting is a comma-separated list, and numeric entries become the character with

@@ -146,6 +146,7 @@ Partial Public Class frmMain
             ' a dialog.
             If InStr(LCase(Command()), "/an") = 0 And InStr(LCase(Command()), "/anx") = 0 Then
                 If (vbNo = MsgBox("Are you sure you want to archive " & IIf(bolArchiveAll, "ALL Items", "all Items between " & Format(DateTimePicker1.Value, "MMM d, yyyy") & " and " & Format(DateTimePicker2.Value, "MMM d, yyyy")) & " in the selected Folders?", vbYesNo + vbQuestion)) Then
+                    bolProcessEvents = True
                     Exit Sub
                 End If
             End If
@@ -475,7 +476,7 @@ Partial Public Class frmMain
                                     'No items...
                                     If IsFirstLevel(oSubFolder) Then
                                         'Do not delete the first level folder
-                                        TreeView1.Nodes(intParm).Checked = False
+                                        colFoundNodes(0).Checked = False
                                     Else
                                         'No items in this folder so delete it
                                         StatusMsg.Text = "Deleteing Folder '" & oSubFolder.Name & "' ..."

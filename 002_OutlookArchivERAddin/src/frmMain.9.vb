@@ -115,7 +115,7 @@ Partial Public Class frmMain
             oNode = Nothing
 
             'search for node
-            oNode = TreeView1.Nodes(strNodeKey)
+            oNode = oInNode.Nodes(strNodeKey)
 
             If oNode Is Nothing Then oNode = oInNode.Nodes.Add(strNodeKey, oInFolder.Folders(i).Name)
             If oNode Is Nothing Then MsgBox(Err.Description)
@@ -276,10 +276,10 @@ Partial Public Class frmMain
 
             'loop to find toplevel node
             For ltraversal = 1 To oFolders.Count
-                If oFolders.Item(ltraversal) Is temp(0) Then
+                If oFolders.Item(ltraversal).Name = temp(0) Then
                     'find child node 
                     For lChildtraversal = 1 To oFolders.Item(ltraversal).Folders.Count
-                        If oFolders.Item(ltraversal).Folders.Item(lChildtraversal) Is temp(1) Then
+                        If oFolders.Item(ltraversal).Folders.Item(lChildtraversal).Name = temp(1) Then
                             oSFolder = oFolders.Item(ltraversal)
                             Exit For
                         End If
@@ -476,7 +476,7 @@ Partial Public Class frmMain
                 lReturn = 2
             Else
                 strBody = inObject.Body
-                If InStr(strBody, "") > 0 Then
+                If InStr(strBody, "{\rtf") > 0 Then
                     lReturn = 3
                 Else
                     lReturn = 1

@@ -173,10 +173,10 @@ Module modINIFunctions
                 'Split Up Each Line, Check if Item Is Key Value
                 'If Key is a Match, Return Key Value
                 'Else Return Default Value
-                strArrayKeyValue = Split(strArrayStringBlock(xFor), cPKeyDiv)
-                ' Splitting on every "=" means only the text up to a second "=" is returned:
-                ' "a=b=c" yields "b" for key "a".
-                If LCase(strKeyName) = LCase(strArrayKeyValue(0)) Then
+                strArrayKeyValue = Split(strArrayStringBlock(xFor), cPKeyDiv, 2)
+                ' Splitting at the first "=" only keeps the rest of the line as the value: "a=b=c"
+                ' yields "b=c" for key "a". A line with no "=" holds no value and is passed over.
+                If UBound(strArrayKeyValue) > 0 And LCase(strKeyName) = LCase(strArrayKeyValue(0)) Then
                     'Key Value Match
                     GetPKeyStringFromBlock = strArrayKeyValue(1)
                     Exit Function

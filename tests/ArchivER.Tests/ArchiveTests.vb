@@ -23,6 +23,8 @@ Public Class ArchiveTests
     <Fact>
     Public Sub ArchivesTwoFoldersInEachFormat()
         Dim strItem As String = File.ReadAllText(Path.Combine(strBox, "Personal Folders/Inbox/0001.item"))
+        ' Its name is too long for a file: it is logged and the session goes on.
+        File.WriteAllText(Path.Combine(strBox, "Archive Folders/Old Mail/0002.item"), "Type: MailItem" & vbLf & "Subject: " & New String("a"c, 300) & vbLf & "ReceivedTime: 2001-01-06 10:00" & vbLf & vbLf & "Body" & vbLf)
         For Each strFormat As String In {"txt", "rtf", "oft", "msg"}
             Archive("/fmt " & strFormat & " /dsn")
             Assert.True(File.Exists(Archived("Archive Folders/Old Mail/Old news." & strFormat)))
@@ -40,6 +42,7 @@ Public Class ArchiveTests
         Next
         Dim strLog As String = File.ReadAllText(Directory.GetFiles(strArchive, "ArchivER_*.log")(0))
         Assert.Contains("Success: Saved [\Personal Folders\Inbox\Roe, Jane [Lunch].", strLog)
+        Assert.Contains("Error: Could not set date for [\Archive Folders\Old Mail\aaaa", strLog)
         Dim xDoc As New Xml.XmlDocument
         xDoc.Load(Directory.GetFiles(strArchive, "ArchivER_*.xml")(0))
         Assert.Equal({"\\Archive Folders\Old Mail", "\\Personal Folders\Inbox"}, xDoc.SelectNodes("/Session/Folders/Folder").Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText).OrderBy(Function(s) s).ToArray())
@@ -49,8 +52,9 @@ Public Class ArchiveTests
     <Fact>
     Public Sub ContactsAndAppointmentsAreSavedAsVCardAndVCal()
         Archive("/fmt rtf /dsn", "Personal Folders\Calendar|Personal Folders\Contacts")
-        Assert.StartsWith("BEGIN:VCARD", File.ReadAllText(Archived("Personal Folders/Contacts/Ann B. Smith.vcd")))
-        Assert.StartsWith("BEGIN:VCALENDAR", File.ReadAllText(Archived("Personal Folders/Calendar/Review of v1.5.vcf")))
+        Assert.StartsWith("BEGIN:VCARD", File.ReadAllText(Archived("Personal Folders/Contacts/Ann B. Smith.vcf")))
+        ' All dates: the appointment next week too.
+        Assert.StartsWith("BEGIN:VCALENDAR", File.ReadAllText(Archived("Personal Folders/Calendar/Review of v1.5.vcs")))
     End Sub
 
     <Fact>
@@ -91,10 +95,12 @@ Public Class ArchiveTests
         File.WriteAllText(strIni, "[Extended Attributes]" & vbLf & "To=To" & vbLf & "Headers=Headers" & vbLf & "Transport=8192030" & vbLf)
         SaveSetting("ArchivER", "Settings", "ExtAttrCfgFile", strIni)
         Archive("/fmt txt /dsn /axn")
-        Dim arrRows() As String = File.ReadAllLines(Directory.GetFiles(strArchive, "ArchivER_*.csv")(0))
+        Dim strCsv As String = File.ReadAllText(Directory.GetFiles(strArchive, "ArchivER_*.csv")(0))
+        Dim arrRows() As String = strCsv.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal("FileName,StoreID,EntryID,To,Headers,Transport", arrRows(0).TrimStart(ChrW(&HFEFF)))
-        Assert.Equal(4, arrRows.Length)
-        Assert.Matches("^""[^""]*Quarterly report\]\.txt"",[0-9A-F]+,[0-9A-F]+,me@example.org,Received: from mail\.example\.org,<FILE:.*\.txt>,$", arrRows.First(Function(r) r.Contains("Quarterly report")))
+        Assert.Equal(3, arrRows.Count(Function(r) r.StartsWith("""")))
+        ' The two-line headers stay one quoted cell.
+        Assert.Matches("\n""[^""\n]*Quarterly report\]\.txt"",[0-9A-F]+,[0-9A-F]+,me@example.org,""Received: from mail\.example\.org\r\nby mx\.example\.org"",<FILE:[^\n]*\.txt>,\n", strCsv)
     End Sub
 
 End Class

@@ -27,6 +27,13 @@ Public Class FormTests
                     End Sub)
     End Sub
 
+    Private Shared Sub DoubleClick(ByVal frm As frmMain, ByVal strPath As String)
+        TestHost.Ui(Sub()
+                        frm.TreeView1.SelectedNode = Node(frm, strPath)
+                        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {EventArgs.Empty})
+                    End Sub)
+    End Sub
+
     Private Shared Function AllNodes(ByVal colNodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
         Return colNodes.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
     End Function
@@ -63,11 +70,27 @@ Public Class FormTests
         Try
             Assert.Empty(Node(frm, "Personal Folders\Inbox").Nodes)
             ' A double-click on a folder with no subfolders shown loads them.
-            TestHost.Ui(Sub()
-                            frm.TreeView1.SelectedNode = Node(frm, "Personal Folders\Inbox")
-                            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {EventArgs.Empty})
-                        End Sub)
+            DoubleClick(frm, "Personal Folders\Inbox")
             Assert.NotNull(Node(frm, "Personal Folders\Inbox\Projects"))
+            ' Again, answered Yes: the folders are loaded once more, not twice. On a store, its folders gone from the mailbox go.
+            TestHost.Answer("Reload the folders?", DialogResult.Yes)
+            DoubleClick(frm, "Personal Folders\Inbox")
+            Assert.Single(Node(frm, "Personal Folders\Inbox").Nodes)
+            Directory.Delete(Path.Combine(Environment.GetEnvironmentVariable("OUTLOOK_MAILBOX"), "Personal Folders/Deleted Items"), True)
+            DoubleClick(frm, "Personal Folders")
+            Assert.Null(Node(frm, "Personal Folders\Deleted Items"))
+            ' A folder whose node has no usable Tag is found by its path.
+            Assert.Equal("\\Personal Folders\Inbox", TestHost.Ui(Function()
+                                                                     frm.TreeView1.SelectedNode = Node(frm, "Personal Folders\Inbox")
+                                                                     frm.TreeView1.SelectedNode.Tag = ""
+                                                                     Return frm.GetSelectedTreeFolder().FolderPath
+                                                                 End Function))
+            ' With no folder selected, Select All and Reload do nothing.
+            TestHost.Ui(Sub()
+                            frm.TreeView1.SelectedNode = Nothing
+                            frm.SelectAllToolStripMenuItem.PerformClick()
+                            frm.Text1ToolStripMenuItem.PerformClick()
+                        End Sub)
 
             SelectAllUnder(frm, "Personal Folders")
             Assert.True(Node(frm, "Personal Folders\Inbox\Projects").Checked)
@@ -85,6 +108,25 @@ Public Class FormTests
                             GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {New TreeNodeMouseClickEventArgs(tnInbox, MouseButtons.Left, 1, 0, 0)})
                         End Sub)
             Assert.True(Node(frm, "Personal Folders\Inbox\Projects").Checked)
+
+            ' Without it, a folder clicked off and the box answered Yes de-selects its subfolders; so does one
+            ' unchecked after an archive was not confirmed.
+            TestHost.Answer("De-select ALL Folders", DialogResult.Yes)
+            TestHost.Answer("Are you sure you want to archive", DialogResult.No)
+            TestHost.Ui(Sub()
+                            frm.chkRecurseFolders.Checked = False
+                            Dim tnInbox As TreeNode = Node(frm, "Personal Folders\Inbox")
+                            tnInbox.Checked = False
+                            GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {New TreeNodeMouseClickEventArgs(tnInbox, MouseButtons.Left, 1, 0, 0)})
+                        End Sub)
+            Assert.False(Node(frm, "Personal Folders\Inbox\Projects").Checked)
+            SelectAllUnder(frm, "Personal Folders\Inbox")
+            TestHost.Ui(Sub()
+                            frm.CommandButton1.PerformClick()
+                            Node(frm, "Personal Folders\Inbox").Checked = False
+                        End Sub)
+            Assert.Equal(2, TestHost.colAnswered.Where(Function(s) s.StartsWith("De-select ALL Folders and Items below 'Inbox'")).Count())
+            Assert.False(Node(frm, "Personal Folders\Inbox\Projects").Checked)
 
             TestHost.Ui(Sub() frm.RefreshToolStripMenuItem.PerformClick())
             Assert.Null(Node(frm, "Personal Folders\Inbox\Projects"))
@@ -142,13 +184,20 @@ Public Class FormTests
     Public Sub AnalyzeCountsTheCheckedFoldersInTheDateRange()
         Dim objWindow As OutlookHost.ExplorerWindow = Nothing
         Dim frm As frmMain = OpenFromToolbar("Archive", objWindow)
+        ' An item that cannot be read at all.
+        File.WriteAllText(Path.Combine(Environment.GetEnvironmentVariable("OUTLOOK_MAILBOX"), "Personal Folders/Inbox/0003.item"), "Type: Unknown" & vbLf & vbLf & "Body" & vbLf)
         Try
             SelectAllUnder(frm, "Personal Folders\Inbox")
-            TestHost.Ui(Sub() frm.Command2.PerformClick())
+            TestHost.Ui(Sub()
+                            frm.txtMaxSubjectLen.Text = "abc"
+                            frm.Command2.PerformClick()
+                        End Sub)
             Assert.Equal("Folders (0/2)", TestHost.Ui(Function() frm.LabelStatus1.Text))
             Assert.Equal("Items (0/2)", TestHost.Ui(Function() frm.LabelStatus2.Text))
             Assert.Equal("Attachments (0/1)", TestHost.Ui(Function() frm.LabelStatus3.Text))
-            Assert.Equal("Access Failures (0/0)", TestHost.Ui(Function() frm.LabelStatus5.Text))
+            Assert.Equal("Access Failures (0/1)", TestHost.Ui(Function() frm.LabelStatus5.Text))
+            Assert.Equal("255", TestHost.Ui(Function() frm.txtMaxSubjectLen.Text))
+            Assert.Equal("A&nalyze", TestHost.Ui(Function() frm.Command2.Text))
             Assert.Equal(1, TestHost.Ui(Function() frm.TabControl1.SelectedIndex))
         Finally
             TestHost.Close(objWindow)

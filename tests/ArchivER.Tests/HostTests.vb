@@ -14,6 +14,14 @@ Public Class HostTests
             Assert.NotNull(TestHost.Find(objWindow, "&Help", "About CALLEMEX Arc&hivER..."))
             Assert.Equal({"Archive", "Properties", "View"}, TestHost.Ui(Function() objWindow.Explorer.CommandBars("ArchivER").Controls.Cast(Of Microsoft.Office.Core.CommandBarControl)().Select(Function(c) c.Caption).ToArray()))
             Assert.Equal("ArchivER", strAppName)
+            ' A menu bar with no File popup, as in another language, gets a top menu of its own.
+            Dim objBar As Microsoft.Office.Core.CommandBar = objWindow.Explorer.CommandBars.ActiveMenuBar
+            TestHost.Ui(Sub()
+                            objBar.Controls(1).Caption = "&Datei"
+                            objWindow.AddIn.GetType().GetMethod("AddToMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objWindow.AddIn, {objWindow.Explorer})
+                        End Sub)
+            Assert.NotNull(TestHost.Find(objWindow, "A&rchive", "&Archive Now"))
+            Assert.Null(TestHost.Find(objWindow, "&Help", "Arc&hive to Files..."))
         Finally
             TestHost.Close(objWindow)
         End Try

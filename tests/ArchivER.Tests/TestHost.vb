@@ -124,15 +124,15 @@ Public NotInheritable Class TestHost
         Return False
     End Function
 
-    ''' <summary>Two stores, nested folders, items of several types and dates, an attachment.</summary>
+    ''' <summary>Two stores, nested folders, items of several types and dates (an appointment next week), an attachment.</summary>
     Public Shared Function MakeMailbox() As String
         Dim strBox As String = Path.Combine(NewFolder(), "mailbox")
         Dim strRecent As String = Format(Now.AddDays(-1), "yyyy-MM-dd HH:mm")
-        Item(strBox, "Personal Folders/Inbox/0001.item", "MailItem", "Subject: Quarterly report", "SenderName: Doe, John", "To: me@example.org", "ReceivedTime: " & strRecent, "TransportMessageHeaders: Received: from mail.example.org")
+        Item(strBox, "Personal Folders/Inbox/0001.item", "MailItem", "Subject: Quarterly report", "SenderName: Doe, John", "To: me@example.org", "ReceivedTime: " & strRecent, "TransportMessageHeaders: Received: from mail.example.org" & vbLf & " by mx.example.org")
         File.WriteAllText(Path.Combine(strBox, "Personal Folders/Inbox/0001.item.attachments/report.txt"), "1 2 3")
         Item(strBox, "Personal Folders/Inbox/0002.item", "MailItem", "Subject: Lunch?", "SenderName: Roe, Jane", "ReceivedTime: 2001-05-10 12:00")
         Item(strBox, "Personal Folders/Inbox/Projects/0001.item", "PostItem", "Subject: Project notes", "CreationTime: " & strRecent)
-        Item(strBox, "Personal Folders/Calendar/0001.item", "AppointmentItem", "Subject: Review of v1.5", "Start: " & strRecent, "Location: Room 1")
+        Item(strBox, "Personal Folders/Calendar/0001.item", "AppointmentItem", "Subject: Review of v1.5", "Start: " & Format(Now.AddDays(7), "yyyy-MM-dd HH:mm"), "Location: Room 1")
         File.WriteAllText(Path.Combine(strBox, "Personal Folders/Calendar/.folder"), "DefaultItemType: 1")
         Item(strBox, "Personal Folders/Contacts/0001.item", "ContactItem", "FullName: Ann B. Smith", "Email1Address: john@example.org", "CreationTime: " & strRecent)
         File.WriteAllText(Path.Combine(strBox, "Personal Folders/Contacts/.folder"), "DefaultItemType: 2")
