@@ -11,7 +11,6 @@ Partial Public Class frmMain
     ''' </summary>
     Public Sub ExportThisFile(ByRef oInFolderItem As Object, ByRef FileName As String, ByVal FileType As Long, ByVal dItemDate As System.DateTime)
 
-        Dim ErrNum As Long
         ' Every failing COM or file call below just continues, so success is judged by Err.Number
         ' and by whether the target file exists afterwards.
         On Error Resume Next

@@ -34,6 +34,15 @@ Public Class FormTests
                     End Sub)
     End Sub
 
+    ''' <summary>Clicks the folder's checkbox: it takes the state, then the tree raises NodeMouseClick.</summary>
+    Private Shared Sub ClickCheckBox(ByVal frm As frmMain, ByVal strPath As String, ByVal bolChecked As Boolean)
+        TestHost.Ui(Sub()
+                        Dim tnFolder As TreeNode = Node(frm, strPath)
+                        tnFolder.Checked = bolChecked
+                        GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {New TreeNodeMouseClickEventArgs(tnFolder, MouseButtons.Left, 1, 0, 0)})
+                    End Sub)
+    End Sub
+
     Private Shared Function AllNodes(ByVal colNodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
         Return colNodes.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
     End Function
@@ -101,24 +110,16 @@ Public Class FormTests
             Assert.False(AllNodes(frm.TreeView1.Nodes).Any(Function(n) n.Checked))
 
             ' With Auto Recurse, checking a folder checks its subfolders.
-            TestHost.Ui(Sub()
-                            frm.chkRecurseFolders.Checked = True
-                            Dim tnInbox As TreeNode = Node(frm, "Personal Folders\Inbox")
-                            tnInbox.Checked = True
-                            GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {New TreeNodeMouseClickEventArgs(tnInbox, MouseButtons.Left, 1, 0, 0)})
-                        End Sub)
+            TestHost.Ui(Sub() frm.chkRecurseFolders.Checked = True)
+            ClickCheckBox(frm, "Personal Folders\Inbox", True)
             Assert.True(Node(frm, "Personal Folders\Inbox\Projects").Checked)
 
             ' Without it, a folder clicked off and the box answered Yes de-selects its subfolders; so does one
             ' unchecked after an archive was not confirmed.
             TestHost.Answer("De-select ALL Folders", DialogResult.Yes)
             TestHost.Answer("Are you sure you want to archive", DialogResult.No)
-            TestHost.Ui(Sub()
-                            frm.chkRecurseFolders.Checked = False
-                            Dim tnInbox As TreeNode = Node(frm, "Personal Folders\Inbox")
-                            tnInbox.Checked = False
-                            GetType(TreeView).GetMethod("OnNodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.TreeView1, {New TreeNodeMouseClickEventArgs(tnInbox, MouseButtons.Left, 1, 0, 0)})
-                        End Sub)
+            TestHost.Ui(Sub() frm.chkRecurseFolders.Checked = False)
+            ClickCheckBox(frm, "Personal Folders\Inbox", False)
             Assert.False(Node(frm, "Personal Folders\Inbox\Projects").Checked)
             SelectAllUnder(frm, "Personal Folders\Inbox")
             TestHost.Ui(Sub()
