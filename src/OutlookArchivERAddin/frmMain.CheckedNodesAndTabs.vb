@@ -207,7 +207,7 @@ Partial Public Class frmMain
         grpExtendedAttributes.Enabled = chkCreateExtendedAttributesFile.Checked
     End Sub
 
-    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles btnSelectExtendedAttributeCfgFile.Click
+    Private Sub btnSelectExtendedAttributeCfgFile_Click(sender As System.Object, e As System.EventArgs) Handles btnSelectExtendedAttributeCfgFile.Click
         OpenFileDialog1.AddExtension = True
         OpenFileDialog1.CheckFileExists = True
         OpenFileDialog1.CheckPathExists = True

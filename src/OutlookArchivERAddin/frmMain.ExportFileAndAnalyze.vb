@@ -55,7 +55,7 @@ Partial Public Class frmMain
                 ' These attachment types stay as saved and return before attributes and date are
                 ' written. Any other attachment is reopened as an Outlook item and, unless MSG is
                 ' wanted, its file is deleted and re-saved under FileNameOnly plus strSuffix.
-                Select Case LCase(FileExtensionOnly1(FileName))
+                Select Case LCase(FileExtensionOnly(FileName))
                     Case "xls", "xlt", "doc", "ppt", "dot"
                         oEntryItem = Nothing
                         Exit Sub
@@ -74,7 +74,7 @@ Partial Public Class frmMain
 
                 ' An extension is appended only when the name has none, so a caller-given
                 ' extension is never replaced here.
-                If FileExtensionOnly1(FileName) = "" Then
+                If FileExtensionOnly(FileName) = "" Then
                     Select Case FileType
                         Case Outlook.OlSaveAsType.olRTF
                             FileName = FileName & ".rtf"

@@ -84,7 +84,7 @@ CreatePathError:
     ''' Returns the text after the last dot, or "" with no dot. The whole string is searched, so
     ''' "a.b\c" gives "b\c".
     ''' </summary>
-    Public Function FileExtensionOnly1(ByVal inFile As String) As String
+    Public Function FileExtensionOnly(ByVal inFile As String) As String
 
         Dim i As Long
 
@@ -97,9 +97,9 @@ CreatePathError:
             End If
         Next i
         If sLoc = 0 Then
-            FileExtensionOnly1 = ""
+            FileExtensionOnly = ""
         Else
-            FileExtensionOnly1 = Mid(inFile, sLoc + 1)
+            FileExtensionOnly = Mid(inFile, sLoc + 1)
         End If
 
     End Function

@@ -54,8 +54,8 @@ Public Class RuleTests
 
     <Fact>
     Public Sub FileNameHelpersSplitPaths()
-        Assert.Equal("b\c", FileExtensionOnly1("a.b\c"))
-        Assert.Equal("", FileExtensionOnly1("noext"))
+        Assert.Equal("b\c", FileExtensionOnly("a.b\c"))
+        Assert.Equal("", FileExtensionOnly("noext"))
         Assert.Equal("report.tar", FileNameOnly("report.tar.gz"))
         Assert.Equal("noext", FileNameOnly("noext"))
         Assert.Equal("COMMAND.COM", FileOnly("C:\COMMAND.COM"))
