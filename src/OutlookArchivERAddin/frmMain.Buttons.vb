@@ -111,10 +111,10 @@ Partial Public Class frmMain
 
         Dim arrArgs() As String
         Dim intParm As Integer
-        Dim strLogFileOK As Boolean
+        Dim bolLogFileOK As Boolean
         Dim xElemSub As XmlElement
         Dim xElemSubParent As XmlElement
-        Dim intImgList As Font
+        Dim fntNode As Font
         Dim colFoundNodes() As TreeNode
         Dim oNode As TreeNode
         Dim bolAccessDenied As Boolean
@@ -318,12 +318,12 @@ Partial Public Class frmMain
         ' in the same second share one log.
         strAppLogFileName = strArchiveDirectory & "\" & strAppName & "_" & Format(Now(), "yyyyMMdd_HHmmss") & ".log"
         objLogFile = My.Computer.FileSystem.OpenTextFileWriter(strAppLogFileName, True)
-        ' strLogFileOK becomes False only when the user answers No. In that case no folders are
+        ' bolLogFileOK becomes False only when the user answers No. In that case no folders are
         ' archived, but the session XML is still saved and the form is reset below.
-        strLogFileOK = True
+        bolLogFileOK = True
         If Err.Number <> 0 Then
             If vbNo = MsgBox("The log file could not be opened or created.  Error: " & Err.Description & "." & vbCrLf & vbCrLf & "Do you want to continue without a log file?", vbYesNo + vbQuestion) Then
-                strLogFileOK = False
+                bolLogFileOK = False
             End If
         End If
 
@@ -376,7 +376,7 @@ Partial Public Class frmMain
                 End If
             End If
         End If
-        If strLogFileOK Then
+        If bolLogFileOK Then
 
             ' Any other index leaves strSuffix and intFileSaveType as they were from the previous
             ' session.
@@ -498,8 +498,8 @@ Partial Public Class frmMain
                                 'There are subfolders...
                                 colFoundNodes(0).Checked = False
                                 If colFoundNodes(0).Tag = "" Then
-                                    intImgList = colFoundNodes(0).NodeFont
-                                    colFoundNodes(0).NodeFont = intImgList
+                                    fntNode = colFoundNodes(0).NodeFont
+                                    colFoundNodes(0).NodeFont = fntNode
                                 Else
                                     'Folder has subfolders
                                     bolAccessDenied = True

@@ -23,39 +23,38 @@ Partial Public Class frmMain
     ''' Trims, maps quotes to apostrophes and filesystem-illegal characters to spaces, collapses
     ''' space runs, applies the optional strip and blank lists, then drops one trailing period.
     ''' </summary>
-    Public Function CleanName(ByVal aa As String) As String
+    Public Function CleanName(ByVal strName As String) As String
 
-        Dim zz As String
-        Dim a As Long
-        Dim b As String
-        zz = aa.Trim
+        Dim strClean As String
+        Dim lngPos As Long
+        strClean = strName.Trim
 
-        For a = zz.Length To 1 Step -1
-            Select Case Mid(zz, a, 1)
+        For lngPos = strClean.Length To 1 Step -1
+            Select Case Mid(strClean, lngPos, 1)
                 ' A plain double quote matches this Case first, so it becomes an apostrophe even
                 ' though the next Case lists it too.
                 Case """", Chr(147), Chr(148) ' various double quote characters
-                    Mid(zz, a, 1) = "'"
+                    Mid(strClean, lngPos, 1) = "'"
                 Case "\", "/", ":", "*", "?", """", "<", ">", vbTab, vbCrLf, vbLf, vbCr, """, """  ' invalid characters for a filesystem file or directory
-                    Mid(zz, a, 1) = " "
+                    Mid(strClean, lngPos, 1) = " "
                 Case Else
             End Select
-        Next a
+        Next lngPos
 
         ' Trims spaces the replacements left at the ends, so "\Inbox" becomes " Inbox" and then
         ' "Inbox".
-        zz = zz.Trim
+        strClean = strClean.Trim
 
-        If InStr(zz, "  ") > 0 Then
+        If InStr(strClean, "  ") > 0 Then
             ' Walks backwards so a removal never shifts positions still to be visited; three
             ' spaces collapse to one over two steps.
-            For a = zz.Length - 1 To 1 Step -1
-                If Mid(zz, a, 2) = "  " Then
-                    ' Remove(a) keeps the first a characters and Mid from a + 2 skips the second
-                    ' space.
-                    zz = zz.Remove(a) & Mid(zz, a + 2)
+            For lngPos = strClean.Length - 1 To 1 Step -1
+                If Mid(strClean, lngPos, 2) = "  " Then
+                    ' Remove(lngPos) keeps the first lngPos characters and Mid from lngPos + 2 skips
+                    ' the second space.
+                    strClean = strClean.Remove(lngPos) & Mid(strClean, lngPos + 2)
                 End If
-            Next a
+            Next lngPos
         End If
 
         ' Errors in either list loop are ignored, and a list whose bounds cannot be read is
@@ -65,10 +64,10 @@ Partial Public Class frmMain
 
         If Not arrInvalidCharsStrip Is Nothing Then
 
-            a = UBound(arrInvalidCharsStrip)
+            lngPos = UBound(arrInvalidCharsStrip)
             If Err.Number = 0 Then
                 For i As Integer = LBound(arrInvalidCharsStrip) To UBound(arrInvalidCharsStrip)
-                    zz = Replace(zz, arrInvalidCharsStrip(i), "")
+                    strClean = Replace(strClean, arrInvalidCharsStrip(i), "")
                 Next
             End If
 
@@ -76,23 +75,20 @@ Partial Public Class frmMain
         Err.Clear()
         If Not arrInvalidCharsBlank Is Nothing Then
 
-            a = UBound(arrInvalidCharsBlank)
+            lngPos = UBound(arrInvalidCharsBlank)
             If Err.Number = 0 Then
                 For i As Integer = LBound(arrInvalidCharsBlank) To UBound(arrInvalidCharsBlank)
-                    zz = Replace(zz, arrInvalidCharsBlank(i), " ")
+                    strClean = Replace(strClean, arrInvalidCharsBlank(i), " ")
                 Next
             End If
 
         End If
         On Error GoTo 0
         ' ad-hoc cleanups
-        If zz.EndsWith(".") Then
-            Dim sz As Integer
-            sz = zz.Length - 1
-            b = zz.Remove(sz)
-            CleanName = b
+        If strClean.EndsWith(".") Then
+            CleanName = strClean.Remove(strClean.Length - 1)
         Else
-            CleanName = zz
+            CleanName = strClean
         End If
     End Function
 
@@ -100,21 +96,21 @@ Partial Public Class frmMain
     ''' Backslash and colon are kept so drive and folder separators survive; spaces are not
     ''' collapsed or trimmed afterwards.
     ''' </summary>
-    Public Function CleanPath(ByVal aa As String) As String
-        Dim zz As String
-        Dim b As Long
-        Dim a As String
-        zz = Trim(aa)
-        a = ""
-        For b = Len(zz) To 1 Step -1
-            a = Mid(zz, b, 1)
-            Select Case a
+    Public Function CleanPath(ByVal strPath As String) As String
+        Dim strClean As String
+        Dim lngPos As Long
+        Dim strChar As String
+        strClean = Trim(strPath)
+        strChar = ""
+        For lngPos = Len(strClean) To 1 Step -1
+            strChar = Mid(strClean, lngPos, 1)
+            Select Case strChar
                 Case Is = "/", "*", "?", """", "<", ">", vbTab, vbCrLf, vbLf, vbCr
-                    Mid(zz, b, 1) = " "
+                    Mid(strClean, lngPos, 1) = " "
                 Case Else
                     ' Do Nothing
             End Select
         Next
-        CleanPath = zz
+        CleanPath = strClean
     End Function
 End Class

@@ -239,7 +239,7 @@ Partial Public Class frmMain
         'Analyzes the checked folders and counts
         'their folders, items, attachments and size
 
-        Dim ErrNum As Long
+        Dim lngIndex As Long
         Dim tnItem As TreeNode
         Dim StartTime, EndTime As DateTime
 
@@ -262,13 +262,12 @@ Partial Public Class frmMain
                 arrInvalidCharsStrip = Split(strInvalidCharsStrip, ",")
                 On Error Resume Next
                 Err.Clear()
-                ' UBound is probed under Resume Next, and the entries are converted only if it
-                ' succeeds. ErrNum is reused as the loop index.
-                ErrNum = UBound(arrInvalidCharsStrip)
+                ' UBound is probed under Resume Next; the entries are converted only if it succeeds.
+                lngIndex = UBound(arrInvalidCharsStrip)
                 If Err.Number = 0 Then
-                    For ErrNum = LBound(arrInvalidCharsStrip) To UBound(arrInvalidCharsStrip)
-                        If IsNumeric(arrInvalidCharsStrip(ErrNum)) Then
-                            arrInvalidCharsStrip(ErrNum) = Chr(CInt(arrInvalidCharsStrip(ErrNum)))
+                    For lngIndex = LBound(arrInvalidCharsStrip) To UBound(arrInvalidCharsStrip)
+                        If IsNumeric(arrInvalidCharsStrip(lngIndex)) Then
+                            arrInvalidCharsStrip(lngIndex) = Chr(CInt(arrInvalidCharsStrip(lngIndex)))
                         End If
                     Next
                 End If
@@ -282,11 +281,11 @@ Partial Public Class frmMain
                 arrInvalidCharsBlank = Split(strInvalidCharsBlank, ",")
                 On Error Resume Next
                 Err.Clear()
-                ErrNum = UBound(arrInvalidCharsBlank)
+                lngIndex = UBound(arrInvalidCharsBlank)
                 If Err.Number = 0 Then
-                    For ErrNum = LBound(arrInvalidCharsBlank) To UBound(arrInvalidCharsBlank)
-                        If IsNumeric(arrInvalidCharsBlank(ErrNum)) Then
-                            arrInvalidCharsBlank(ErrNum) = Chr(CInt(arrInvalidCharsBlank(ErrNum)))
+                    For lngIndex = LBound(arrInvalidCharsBlank) To UBound(arrInvalidCharsBlank)
+                        If IsNumeric(arrInvalidCharsBlank(lngIndex)) Then
+                            arrInvalidCharsBlank(lngIndex) = Chr(CInt(arrInvalidCharsBlank(lngIndex)))
                         End If
                     Next
                 End If

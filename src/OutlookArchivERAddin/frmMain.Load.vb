@@ -4,12 +4,12 @@ Partial Public Class frmMain
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Cursor = Cursors.WaitCursor
         Dim aStr() As String
-        Dim aStm() As String
+        Dim aFolders() As String
         Dim bolFoundFolder As Boolean
         Dim lngCount As Long
         Dim lngCount2 As Long
         Dim i As Integer
-        Dim lngCount3 As Long
+        Dim lngDaysBack As Long
         Dim strTmp As String
         strTmp = GetSetting(strAppName, "Settings", "DefaultSave", 1)
         SetNumeric(txtMaxSubjectLen.Handle)
@@ -217,7 +217,7 @@ Partial Public Class frmMain
             SetDatePicker()
         Else
             ' -1 means /ads gave no day count.
-            lngCount3 = -1
+            lngDaysBack = -1
             If GetArg("ads", strTmp, "/") Then
                 ' A date passes only in month-day-year form with dashes. For example, "3-15-2023"
                 ' splits into three parts and gives DateSerial(2023, 3, 15). A date with slashes
@@ -241,7 +241,7 @@ Partial Public Class frmMain
                     End If
                 ElseIf IsNumeric(strTmp) Then
                     ' A number is a day count back from the end date, and its sign is ignored.
-                    lngCount3 = Math.Abs(CLng(strTmp))
+                    lngDaysBack = Math.Abs(CLng(strTmp))
                 Else
                     MsgBox("Error:  /ads is an invalid Date or number", MsgBoxStyle.OkOnly)
                 End If
@@ -262,8 +262,8 @@ Partial Public Class frmMain
                         End If
                         ' The start is set only after the end is known, because the /ads count is
                         ' measured from the end date.
-                        If lngCount3 > -1 Then
-                            DateTimePicker1.Value = DateAdd("d", -lngCount3, DateTimePicker2.Value)
+                        If lngDaysBack > -1 Then
+                            DateTimePicker1.Value = DateAdd("d", -lngDaysBack, DateTimePicker2.Value)
                         End If
                     Else
                         MsgBox("Error:  /ade is an invalid Date or number", MsgBoxStyle.OkOnly)
@@ -273,16 +273,16 @@ Partial Public Class frmMain
                     ' back. The days count back from MaxDate, the current moment, as a later Now
                     ' could already be past it.
                     DateTimePicker2.Value = DateAdd("d", -Math.Abs(CLng(strTmp)), DateTimePicker2.MaxDate)
-                    If lngCount3 > -1 Then
-                        DateTimePicker1.Value = DateAdd("d", -lngCount3, DateTimePicker2.Value)
+                    If lngDaysBack > -1 Then
+                        DateTimePicker1.Value = DateAdd("d", -lngDaysBack, DateTimePicker2.Value)
                     End If
                 Else
                     MsgBox("Error:  /ade is an invalid Date or number", MsgBoxStyle.OkOnly)
                 End If
-            ElseIf lngCount3 > -1 Then
+            ElseIf lngDaysBack > -1 Then
                 ' With no /ade, the count runs back from the end picker, which holds the current
                 ' time here.
-                DateTimePicker1.Value = DateAdd("d", -lngCount3, DateTimePicker2.Value)
+                DateTimePicker1.Value = DateAdd("d", -lngDaysBack, DateTimePicker2.Value)
             End If
 
             ' A reversed range only raises a warning. Both picker values are left as they are.
@@ -295,12 +295,12 @@ Partial Public Class frmMain
         If GetArg("af", strTmp, "/") Then
             ' Folders are separated by "|" and matched against the paths of all nodes without regard
             ' to case.
-            aStm = Split(strTmp, "|")
-            For lngCount = LBound(aStm) To UBound(aStm)
-                If Trim(aStm(lngCount)) <> "" Then
+            aFolders = Split(strTmp, "|")
+            For lngCount = LBound(aFolders) To UBound(aFolders)
+                If Trim(aFolders(lngCount)) <> "" Then
                     bolFoundFolder = False
                     For i = 0 To AllNodes().Count - 1
-                        If LCase(AllNodes()(i).FullPath) = LCase(aStm(lngCount)) Then
+                        If LCase(AllNodes()(i).FullPath) = LCase(aFolders(lngCount)) Then
                             AllNodes()(i).Checked = True
                             bolFoundFolder = True
                             ' SelectedNode is set first; the handler gets Nothing for its sender.
@@ -311,7 +311,7 @@ Partial Public Class frmMain
                         End If
                     Next i
                     If Not bolFoundFolder Then
-                        aStr = Split(aStm(lngCount), "\")
+                        aStr = Split(aFolders(lngCount), "\")
                         ' When there is no exact match, growing prefixes are tried. For example,
                         ' "Inbox\Projects" tries "Inbox" and then "Inbox\Projects".
                         For lngCount2 = LBound(aStr) To UBound(aStr)

@@ -22,7 +22,7 @@ Partial Public Class frmMain
         Dim i As Long
         Dim x As String
         Dim ItemType As String
-        Dim oInMail As Long
+        Dim lngSize As Long
         Dim bolWillArchive As Boolean
         Dim intTries As Integer
 
@@ -61,7 +61,7 @@ Partial Public Class frmMain
             If bolArchiveAll Then
                 ' Reading Size makes an unreadable item raise an error, which the check below
                 ' counts as an access failure.
-                oInMail = oInFolder.Items(i).Size
+                lngSize = oInFolder.Items(i).Size
                 bolWillArchive = True
             Else
 

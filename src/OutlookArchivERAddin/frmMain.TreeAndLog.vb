@@ -269,17 +269,17 @@ Partial Public Class frmMain
 
         If oSFolder Is Nothing Then
 
-            Dim temp() As String
+            Dim aryPath() As String
 
             'split selected FullPath in treeview
-            temp = Split(TreeView1.SelectedNode.FullPath, "\")
+            aryPath = Split(TreeView1.SelectedNode.FullPath, "\")
 
             'loop to find toplevel node
             For ltraversal = 1 To oFolders.Count
-                If oFolders.Item(ltraversal).Name = temp(0) Then
+                If oFolders.Item(ltraversal).Name = aryPath(0) Then
                     'find child node 
                     For lChildtraversal = 1 To oFolders.Item(ltraversal).Folders.Count
-                        If oFolders.Item(ltraversal).Folders.Item(lChildtraversal).Name = temp(1) Then
+                        If oFolders.Item(ltraversal).Folders.Item(lChildtraversal).Name = aryPath(1) Then
                             oSFolder = oFolders.Item(ltraversal)
                             Exit For
                         End If
@@ -288,11 +288,11 @@ Partial Public Class frmMain
                 End If
             Next
 
-            If UBound(temp) > 0 Then
+            If UBound(aryPath) > 0 Then
                 'loop to find sub-child node
-                For ltraversal = CInt(LBound(temp) + 1) To UBound(temp)
+                For ltraversal = LBound(aryPath) + 1 To UBound(aryPath)
                     oCFolder = Nothing
-                    oCFolder = oSFolder.Folders.Item(temp(CInt(ltraversal)))
+                    oCFolder = oSFolder.Folders.Item(aryPath(ltraversal))
                     ' A path segment that cannot be found makes the whole result Nothing, not a
                     ' partial match.
                     If oCFolder Is Nothing Then
@@ -300,7 +300,7 @@ Partial Public Class frmMain
                         Exit For
                     Else
                         oCFolder = Nothing
-                        oSFolder = oSFolder.Folders.Item(temp(CInt(ltraversal)))
+                        oSFolder = oSFolder.Folders.Item(aryPath(ltraversal))
                     End If
                 Next
             End If
