@@ -37,8 +37,8 @@ Partial Public NotInheritable Class ThisApplication
     Private _tbbArchivERArchive As Microsoft.Office.Core.CommandBarButton = Nothing
     Private _tbbArchivERProperties As Microsoft.Office.Core.CommandBarButton = Nothing
     Private _tbbArchivERView As Microsoft.Office.Core.CommandBarButton = Nothing
-    Private _tbbArchivERText As Microsoft.Office.Core.CommandBarButton = Nothing
-    Private _tbbArchivERText2 As Microsoft.Office.Core.CommandBarButton = Nothing
+    Private _tbbArchivERTest As Microsoft.Office.Core.CommandBarButton = Nothing
+    Private _tbbArchivERTest2 As Microsoft.Office.Core.CommandBarButton = Nothing
     Private selectExplorers As Outlook.Explorers = Nothing
     ''' <summary>
     ''' These are FaceId values. Index 0 goes to View, index 4 to Properties and the last one to the
@@ -175,8 +175,8 @@ Partial Public NotInheritable Class ThisApplication
         AddToMenu(_AppOutlook.ActiveExplorer)
         AddToolbar(_AppOutlook.ActiveExplorer)
         If InStr(LCase(Command()), "/an") > 0 Then
-            Dim frmUseful As New frmMain
-            frmUseful.Show()
+            Dim frmArchive As New frmMain
+            frmArchive.Show()
         End If
     End Sub
 
@@ -189,8 +189,8 @@ Partial Public NotInheritable Class ThisApplication
         _tbbArchivERProperties = AddToolbarButton("Properties", "Settings", arrIcons(4))
         _tbbArchivERView = AddToolbarButton("View", "View", arrIcons(0))
         If boldebug Then
-            _tbbArchivERText = AddToolbarButton("Test", "Test", 1)
-            _tbbArchivERText2 = AddToolbarButton("FaceId# " & arrIcons(0), "0", arrIcons(0))
+            _tbbArchivERTest = AddToolbarButton("Test", "Test", 1)
+            _tbbArchivERTest2 = AddToolbarButton("FaceId# " & arrIcons(0), "0", arrIcons(0))
         End If
         _tbArchivER.Visible = True
     End Sub
@@ -427,26 +427,25 @@ Partial Public NotInheritable Class ThisApplication
         Next
     End Sub
     Private Sub ButtonClick(ByVal ctrl As Microsoft.Office.Core.CommandBarButton, ByRef Cancel As Boolean)
-        Dim frmUseful As New frmMain
-        Dim retval As Integer
-        Dim stringout As String
+        Dim frmArchive As New frmMain
+        Dim strLocation As String
         ' Dispatches on the button's Tag. Any tag not listed is treated as a numeric icon index.
         Select Case ctrl.Tag
             Case "Archive"
-                frmUseful.SelectedTab = frmMain.Tabs.Archive
-                frmUseful.Show()
+                frmArchive.SelectedTab = frmMain.Tabs.Archive
+                frmArchive.Show()
             Case "Settings"
-                frmUseful.SelectedTab = frmMain.Tabs.Settings
-                frmUseful.Show()
+                frmArchive.SelectedTab = frmMain.Tabs.Settings
+                frmArchive.Show()
             Case "View"
                 ' Same path check and Explorer launch as the View menu handler.
-                stringout = GetSetting(strAppName, "Settings", "Location", "")
-                If stringout.Trim = "" Then
+                strLocation = GetSetting(strAppName, "Settings", "Location", "")
+                If strLocation.Trim = "" Then
                     MsgBox("Archive Path is not Configured.")
                     Exit Sub
                 End If
-                If My.Computer.FileSystem.DirectoryExists(stringout) Then
-                    retval = MyStart("Explorer.exe", "/e, " & stringout)
+                If My.Computer.FileSystem.DirectoryExists(strLocation) Then
+                    MyStart("Explorer.exe", "/e, " & strLocation)
                 Else
                     MsgBox("Archive Path does not exist or access is denied.")
                 End If
@@ -467,8 +466,8 @@ Partial Public NotInheritable Class ThisApplication
 
     End Sub
     Private Sub _mnuArchive_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles _mnuArchive.Click
-        Dim frmUseful As New frmMain
-        frmUseful.Show()
+        Dim frmArchive As New frmMain
+        frmArchive.Show()
     End Sub
 
     Private Sub _mnuArchive2_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles _mnuArchive2.Click
@@ -476,33 +475,32 @@ Partial Public NotInheritable Class ThisApplication
     End Sub
 
     Private Sub _mnuProperties_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles _mnuProperties.Click
-        Dim frmUseful As New frmMain
-        frmUseful.SelectedTab = frmMain.Tabs.Settings
-        frmUseful.Show()
+        Dim frmArchive As New frmMain
+        frmArchive.SelectedTab = frmMain.Tabs.Settings
+        frmArchive.Show()
     End Sub
 
     Private Sub _mnuAbout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles _mnuAbout.Click
         ' A form shown with ShowDialog is not disposed when it closes, so it is disposed
         ' explicitly once the dialog returns.
-        Dim frmUseful As New AboutBox1()
-        frmUseful.ShowDialog()
-        frmUseful.Dispose()
-        frmUseful = Nothing
+        Dim frmAbout As New AboutBox1()
+        frmAbout.ShowDialog()
+        frmAbout.Dispose()
+        frmAbout = Nothing
     End Sub
 
     Private Sub _mnuView_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles _mnuView.Click
-        Dim blnResult As Integer
-        Dim stringout As String
+        Dim strLocation As String
         ' An empty or whitespace-only setting counts as not configured. GetSetting returns "" when
         ' the key is absent.
-        stringout = GetSetting(strAppName, "Settings", "Location", "")
-        If stringout.Trim = "" Then
+        strLocation = GetSetting(strAppName, "Settings", "Location", "")
+        If strLocation.Trim = "" Then
             MsgBox("Archive Path is not Configured.")
             Exit Sub
         End If
-        If My.Computer.FileSystem.DirectoryExists(stringout) Then
+        If My.Computer.FileSystem.DirectoryExists(strLocation) Then
             ' The "/e," switch opens Explorer with the folder tree alongside the archive folder.
-            blnResult = MyStart("Explorer.exe", "/e, " & stringout)
+            MyStart("Explorer.exe", "/e, " & strLocation)
         Else
             MsgBox("Archive Path does not exist or access is denied.")
         End If
