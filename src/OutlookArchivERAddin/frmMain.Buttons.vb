@@ -1,4 +1,5 @@
 Imports System.Xml
+Imports Microsoft.Office.Interop
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
@@ -383,16 +384,16 @@ Partial Public Class frmMain
             Select Case ComboBox1.SelectedIndex
                 Case 0 'TXT File
                     strSuffix = ".txt"
-                    intFileSaveType = 0
+                    intFileSaveType = Outlook.OlSaveAsType.olTXT
                 Case 1 'RTF File
                     strSuffix = ".rtf"
-                    intFileSaveType = 1
+                    intFileSaveType = Outlook.OlSaveAsType.olRTF
                 Case 2 'OFT File
                     strSuffix = ".oft"
-                    intFileSaveType = 2
+                    intFileSaveType = Outlook.OlSaveAsType.olTemplate
                 Case 3 'MSG File
                     strSuffix = ".msg"
-                    intFileSaveType = 3
+                    intFileSaveType = Outlook.OlSaveAsType.olMSG
             End Select
 
             dtStartTime = Now ' Start time

@@ -138,7 +138,7 @@ Partial Public Class frmMain
 
     Private Sub TabControl1_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
         Select Case TabControl1.SelectedIndex
-            Case 0
+            Case Tabs.Archive
                 If TreeView1.Nodes.Count = 0 Then
                     bolAnalyzing = True
                     LoadOutlookFolders()

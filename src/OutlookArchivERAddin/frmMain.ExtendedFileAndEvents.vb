@@ -239,7 +239,7 @@ Partial Public Class frmMain
         ' The folder tree and dates are not reset while an archive or analysis run is active.
         If bolArchiving Or bolAnalyzing Then Exit Sub
 
-        Me.TabControl1.SelectTab(0)
+        Me.TabControl1.SelectTab(Tabs.Archive)
 
         ' MaxDate is raised to the current moment before Value is assigned. DateTimePicker2 then
         ' takes its MaxDate, as a later Now could already be past it.
@@ -456,16 +456,16 @@ Partial Public Class frmMain
 
     Function SetNumeric(ByVal hwnd As Long) As Boolean
         Dim ret As Long
-        Dim Lng As Long
+        Dim lngStyle As Long
 
-        ' SetWindowLong returns the previous style, so SetNumeric is False when bit &H2000 was
+        ' SetWindowLong returns the previous style, so SetNumeric is False when ES_NUMBER was
         ' already set.
         ret = GetWindowLong(hwnd, GWL_STYLE)
 
-        Lng = CLng(ret Or &H2000)
+        lngStyle = ret Or ES_NUMBER
 
-        ret = SetWindowLong(CInt(hwnd), GWL_STYLE, CInt(Lng))
-        SetNumeric = (Lng <> ret)
+        ret = SetWindowLong(hwnd, GWL_STYLE, lngStyle)
+        SetNumeric = (lngStyle <> ret)
     End Function
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick

@@ -100,7 +100,7 @@ Partial Public Class frmMain
 
         TabControl1.SelectTab(SelectedTab)
         Application.DoEvents()
-        If SelectedTab = 0 And TreeView1.Nodes.Count = 0 Then
+        If SelectedTab = Tabs.Archive And TreeView1.Nodes.Count = 0 Then
             bolAnalyzing = True
             LoadOutlookFolders()
             bolAnalyzing = False

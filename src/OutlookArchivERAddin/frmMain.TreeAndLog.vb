@@ -381,8 +381,8 @@ Partial Public Class frmMain
 
         Else 'textbox was empty
             If CurrCheckedItems > 0 Then
-                ' No prompt is shown while tab index 2 is displayed.
-                If TabControl1.SelectedIndex <> 2 Then
+                ' No prompt is shown while the Settings tab is displayed.
+                If TabControl1.SelectedIndex <> Tabs.Settings Then
                     If MsgBoxResult.Yes = MsgBox("You need to set the Archive directory to enable Archiving.  Do you want to set it now?", MsgBoxStyle.YesNo Or MsgBoxStyle.Information) Then
                         CommandButton2_Click(Nothing, Nothing)
                     End If
@@ -463,23 +463,23 @@ Partial Public Class frmMain
         Err.Clear()
 
         lReturn = inObject.BodyFormat
-        ' 0 is olFormatUnspecified. That, or error 438 (property not supported), falls back to
-        ' probing the body properties.
-        If Err.Number = 438 Or lReturn = 0 Then
+        ' olFormatUnspecified, or error 438 (property not supported), falls back to probing the
+        ' body properties.
+        If Err.Number = 438 Or lReturn = Outlook.OlBodyFormat.olFormatUnspecified Then
             'if subject is not a mailitem or does not suppord the bodyformat
             'then, check for htmlbody and then assign to format variable
             Err.Clear()
             strBody = inObject.HTMLBody
 
             If Err.Number = 0 Then
-                ' 2 is olFormatHTML. It is assumed whenever HTMLBody can be read.
-                lReturn = 2
+                ' HTML is assumed whenever HTMLBody can be read.
+                lReturn = Outlook.OlBodyFormat.olFormatHTML
             Else
                 strBody = inObject.Body
                 If InStr(strBody, "{\rtf") > 0 Then
-                    lReturn = 3
+                    lReturn = Outlook.OlBodyFormat.olFormatRichText
                 Else
-                    lReturn = 1
+                    lReturn = Outlook.OlBodyFormat.olFormatPlain
                 End If
             End If
         Else
