@@ -27,14 +27,14 @@ Partial Public Class frmMain
         ' The CDO message is looked up with the item's StoreID, then the parent folder's StoreID,
         ' then with no store, stopping at the first lookup that returns something.
         If Not oCDO Is Nothing Then
-            oCDOEntryItem = CType(oCDO, MAPI._Session).GetMessage(oEntryItem.EntryID, oEntryItem.StoreID)
+            oCDOEntryItem = oCDO.GetMessage(oEntryItem.EntryID, oEntryItem.StoreID)
 
             If oCDOEntryItem Is Nothing Then
-                oCDOEntryItem = CType(oCDO, MAPI._Session).GetMessage(oEntryItem.EntryID, oEntryItem.Parent.StoreID)
+                oCDOEntryItem = oCDO.GetMessage(oEntryItem.EntryID, oEntryItem.Parent.StoreID)
             End If
 
             If oCDOEntryItem Is Nothing Then
-                oCDOEntryItem = CType(oCDO, MAPI._Session).GetMessage(oEntryItem.EntryID)
+                oCDOEntryItem = oCDO.GetMessage(oEntryItem.EntryID)
             End If
         End If
 

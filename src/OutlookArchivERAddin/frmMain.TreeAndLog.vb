@@ -23,16 +23,16 @@ Partial Public Class frmMain
     Public Sub InitFormItems()
 
         'startup values
-        TotalFolders = CDbl(0)
-        TotalItems = CDbl(0)
-        TotalAttachments = CDbl(0)
-        TotalBytes = CDbl(0)
-        TotalAccessDenied = CDbl(0)
-        CurrFolder = CDbl(0)
-        CurrItem = CDbl(0)
-        CurrAttachment = CDbl(0)
-        CurrByte = CDbl(0)
-        CurrAccessDenied = CDbl(0)
+        TotalFolders = 0
+        TotalItems = 0
+        TotalAttachments = 0
+        TotalBytes = 0
+        TotalAccessDenied = 0
+        CurrFolder = 0
+        CurrItem = 0
+        CurrAttachment = 0
+        CurrByte = 0
+        CurrAccessDenied = 0
 
         'mimimum values
         ProgressBar1.Minimum = 0
@@ -180,11 +180,11 @@ Partial Public Class frmMain
 
         If lngStart > 0 Then
             lngStart = lngStart + 1
-            strTemp = Mid(strPath, CInt(lngStart))
+            strTemp = Mid(strPath, lngStart)
             lngEnd = InStr(strTemp, ".") - 1
 
             If lngEnd > 0 Then
-                GetItem = strTemp.Remove(CInt(lngEnd))
+                GetItem = strTemp.Remove(lngEnd)
             Else
                 GetItem = strTemp
             End If
@@ -205,7 +205,7 @@ Partial Public Class frmMain
         ' both " (" and "B)" appear, and it is cut at the first " (".
         If InStr(InFolder, " (") > 0 And InStr(InFolder, "B)") > 0 Then
             X = InStr(InFolder, " (")
-            If X > 0 Then CleanFolderName = InFolder.Remove(CInt(X - 1))
+            If X > 0 Then CleanFolderName = InFolder.Remove(X - 1)
         End If
     End Function
 
@@ -438,7 +438,7 @@ Partial Public Class frmMain
             'clear error
             Err.Clear()
             ' A store whose Folders cannot be read sets Err and is skipped.
-            lCount = CInt(oFolders.Item(lTraversal).Folders.Count)
+            lCount = oFolders.Item(lTraversal).Folders.Count
 
             If Err.Number = 0 Then
                 For lCount = 1 To oFolders.Item(lTraversal).Folders.Count

@@ -5,22 +5,16 @@ Imports Microsoft.Office.Interop.Outlook
 
 Namespace MAPI
 
-    Public Interface _Session
-        Sub Logon(Optional ByVal ProfileName As Object = Nothing, Optional ByVal ProfilePassword As Object = Nothing, Optional ByVal ShowDialog As Object = Nothing, Optional ByVal NewSession As Object = Nothing)
-        Function GetMessage(ByVal ID As Object, Optional ByVal StoreID As Object = Nothing) As Object
-    End Interface
-
     Public Class Session
-        Implements _Session
 
         Private objNameSpace As [NameSpace]
 
-        Public Sub Logon(Optional ByVal ProfileName As Object = Nothing, Optional ByVal ProfilePassword As Object = Nothing, Optional ByVal ShowDialog As Object = Nothing, Optional ByVal NewSession As Object = Nothing) Implements _Session.Logon
+        Public Sub Logon(Optional ByVal ProfileName As Object = Nothing, Optional ByVal ProfilePassword As Object = Nothing, Optional ByVal ShowDialog As Object = Nothing, Optional ByVal NewSession As Object = Nothing)
             objNameSpace = New ApplicationClass(Environment.GetEnvironmentVariable("OUTLOOK_MAILBOX")).GetNamespace("MAPI")
         End Sub
 
         ''' <summary>Nothing when no item has that EntryID in that store.</summary>
-        Public Function GetMessage(ByVal ID As Object, Optional ByVal StoreID As Object = Nothing) As Object Implements _Session.GetMessage
+        Public Function GetMessage(ByVal ID As Object, Optional ByVal StoreID As Object = Nothing) As Object
             Dim strPath As String = objNameSpace.Root & "/" & EntryIDs.ToPath(CStr(ID))
             If Not File.Exists(strPath) Then Return Nothing
             Dim objFolder As MAPIFolder = objNameSpace.GetFolderFromID(EntryIDs.FromPath(objNameSpace.Root, Path.GetDirectoryName(strPath)))
