@@ -4,12 +4,6 @@ Imports Microsoft.Office.Interop
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "Command1 -- Archive"
-#End Region
-#Region "Command2 -- Choose Archive Directory"
-#End Region
-#Region "Command3 -- Close"
-#End Region
 #Region "Command4_Click() -- Open Archive Folder"
 
     Private Sub Command4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Command4.Click

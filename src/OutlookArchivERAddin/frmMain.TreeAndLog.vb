@@ -9,17 +9,6 @@ Imports System.IO
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    'variables used all over
-
-    'Scan Statistics
-
-
-    'Message Archive Statistics 
-
-    'Current settings
-
-    'Misc
-
     Public Sub InitFormItems()
 
         'startup values
