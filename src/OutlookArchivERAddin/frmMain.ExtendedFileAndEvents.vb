@@ -20,7 +20,7 @@ Partial Public Class frmMain
         ByVal strFilePath As String)
 
         ' Resume Next is what keeps a row going when an item type lacks a property or a getter
-        ' throws. The assignment then fails, strEntryID keeps the empty string set for that
+        ' throws. The assignment then fails, strCellValue keeps the empty string set for that
         ' column, and the column is still written.
         On Error Resume Next
 
@@ -39,7 +39,7 @@ Partial Public Class frmMain
         Dim strOutputLine As String
         Dim strCDOItemID As String
 
-        Dim strEntryID As String
+        Dim strCellValue As String
 
         strCDOItemID = ""
         strOutputLine = """" & strFilePath & """"
@@ -56,11 +56,11 @@ Partial Public Class frmMain
 
         Err.Clear()
 
-        strEntryID = CallByName(objOutlookItem, "EntryId", CallType.Get)
+        strCellValue = CallByName(objOutlookItem, "EntryId", CallType.Get)
 
         ' The EntryID column is filled only when the late-bound read succeeded; else it is empty.
         If Err.Number = 0 Then
-            strOutputLine = strOutputLine & "," & strEntryID
+            strOutputLine = strOutputLine & "," & strCellValue
         Else
             strOutputLine = strOutputLine & ","
         End If
@@ -83,7 +83,7 @@ Partial Public Class frmMain
             For lngCDO = lngCDOLBound To lngCDOUBound
                 Err.Clear()
 
-                strEntryID = ""
+                strCellValue = ""
 
                 If IsNumeric(strCDOItems(lngCDO)) Then
                     If Not objCDOItem Is Nothing Then
@@ -92,9 +92,9 @@ Partial Public Class frmMain
                         ' visited.
                         lngCDOLBound = CLng(strCDOItems(lngCDO))
                         objProperty = objCDOItem.Fields(lngCDOLBound)
-                        strEntryID = objProperty.Value
+                        strCellValue = objProperty.Value
 
-                        If strEntryID <> "" Then
+                        If strCellValue <> "" Then
                             ' A non-empty numeric field goes to HeaderDetails\<id>.txt beside the
                             ' output file, and the CSV cell becomes "<FILE:path>". The folder is
                             ' created on first use, and an existing file of the same name is
@@ -109,115 +109,115 @@ Partial Public Class frmMain
 
                             Dim objHeaderFile As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(strHeaderFile,
                                 False)
-                            objHeaderFile.Write(strEntryID)
+                            objHeaderFile.Write(strCellValue)
                             objHeaderFile.WriteLine()
                             objHeaderFile.Close()
 
-                            strEntryID = "<FILE:" & strHeaderFile & ">"
+                            strCellValue = "<FILE:" & strHeaderFile & ">"
                         End If
                     End If
                 Else
                     Select Case LCase(strCDOItems(lngCDO))
                         Case "headers"
                             If Not objCDOItem Is Nothing Then
-                                strEntryID = objCDOItem.Fields(&H7D001E).Value
+                                strCellValue = objCDOItem.Fields(&H7D001E).Value
                             End If
 
                         Case "conversationtopic"
-                            strEntryID = objOutlookItem.ConversationTopic
+                            strCellValue = objOutlookItem.ConversationTopic
 
                         Case "conversationindex"
-                            strEntryID = objOutlookItem.ConversationIndex
+                            strCellValue = objOutlookItem.ConversationIndex
 
                         Case "categories"
-                            strEntryID = objOutlookItem.Categories
+                            strCellValue = objOutlookItem.Categories
 
                         Case "companies"
-                            strEntryID = objOutlookItem.Companies
+                            strCellValue = objOutlookItem.Companies
 
                         Case "creationtime"
                             ' Outlook reports an unset date as 1/1/4501, so that value leaves the
                             ' column empty instead of writing the placeholder date. The same check
                             ' guards every date column below.
                             If objOutlookItem.TimeCreated <> CDate("01/01/4501") Then
-                                strEntryID = objOutlookItem.TimeCreated
+                                strCellValue = objOutlookItem.TimeCreated
                             End If
 
                         Case "expirytime"
                             If objOutlookItem.ExpiryTime <> CDate("01/01/4501") Then
-                                strEntryID = objOutlookItem.ExpiryTime
+                                strCellValue = objOutlookItem.ExpiryTime
                             End If
 
                         Case "flagdueby"
                             If objOutlookItem.FlagDueBy <> CDate("01/01/4501") Then
-                                strEntryID = objOutlookItem.FlagDueBy
+                                strCellValue = objOutlookItem.FlagDueBy
                             End If
 
                         Case "flagrequest"
-                            strEntryID = objOutlookItem.FlagRequest
+                            strCellValue = objOutlookItem.FlagRequest
 
                         Case "lastmodificationtime"
                             If objOutlookItem.LastModificationTime <> CDate("01/01/4501") Then
-                                strEntryID = objOutlookItem.LastModificationTime
+                                strCellValue = objOutlookItem.LastModificationTime
                             End If
 
                         Case "mileage"
-                            strEntryID = objOutlookItem.Mileage
+                            strCellValue = objOutlookItem.Mileage
 
                         Case "noaging"
-                            strEntryID = objOutlookItem.NoAging
+                            strCellValue = objOutlookItem.NoAging
 
                         Case "originatordeliveryreportrequested"
-                            strEntryID = objOutlookItem.OriginatorDeliveryReportRequested
+                            strCellValue = objOutlookItem.OriginatorDeliveryReportRequested
 
                         Case "readreceiptrequested"
-                            strEntryID = objOutlookItem.ReadReceiptRequested
+                            strCellValue = objOutlookItem.ReadReceiptRequested
 
                         Case "timereceived"
                             If objOutlookItem.TimeReceived <> CDate("01/01/4501") Then
-                                strEntryID = objOutlookItem.TimeReceived
+                                strCellValue = objOutlookItem.TimeReceived
                             End If
 
                         Case "remindertime"
                             If objOutlookItem.ReminderTime <> CDate("01/01/4501") Then
-                                strEntryID = objOutlookItem.ReminderTime
+                                strCellValue = objOutlookItem.ReminderTime
                             End If
 
                         Case "sensitivity"
-                            strEntryID = objOutlookItem.Sensitivity
+                            strCellValue = objOutlookItem.Sensitivity
 
                         Case "sent"
-                            strEntryID = objOutlookItem.Sent
+                            strCellValue = objOutlookItem.Sent
 
                         Case "timesent"
                             If objOutlookItem.TimeSent <> CDate("01/01/4501") Then
-                                strEntryID = objOutlookItem.TimeSent
+                                strCellValue = objOutlookItem.TimeSent
                             End If
 
                         Case "sentonbehalfofname"
-                            strEntryID = objOutlookItem.SentOnBehalfOfName
+                            strCellValue = objOutlookItem.SentOnBehalfOfName
 
                         Case "submitted"
-                            strEntryID = objOutlookItem.Submitted
+                            strCellValue = objOutlookItem.Submitted
 
                         Case "to"
-                            strEntryID = objOutlookItem.To
+                            strCellValue = objOutlookItem.To
 
                         Case "cc"
-                            strEntryID = objOutlookItem.CC
+                            strCellValue = objOutlookItem.CC
 
                         Case "bcc"
-                            strEntryID = objOutlookItem.BCC
+                            strCellValue = objOutlookItem.BCC
                     End Select
                 End If
 
                 ' A value containing a comma, a double quote or a line break is wrapped in double
                 ' quotes, its own double quotes doubled, so it stays one column.
-                If InStr(strEntryID, ",") > 0 Or InStr(strEntryID, """") > 0 Or InStr(strEntryID, vbLf) > 0 Or InStr(strEntryID, vbCr) > 0 Then
-                    strEntryID = """" & Replace(strEntryID, """", """""") & """"
+                If InStr(strCellValue, ",") > 0 Or InStr(strCellValue, """") > 0 Or InStr(strCellValue, vbLf) > 0 Or InStr(strCellValue, vbCr) > 0 Then
+                    strCellValue = """" & Replace(strCellValue, """", """""") & """"
                 End If
 
-                strOutputLine = strOutputLine & "," & strEntryID
+                strOutputLine = strOutputLine & "," & strCellValue
             Next lngCDO
         End If
 
